@@ -1,0 +1,14 @@
+Module VersionInfo
+
+  Friend Const IsBeta As Boolean = False
+
+  Friend Function MyFileVersion() As Version
+    Return Reflection.Assembly.GetExecutingAssembly.GetName.Version
+  End Function
+
+  Friend Function My3PartFileVersion() As Version
+    Dim v = MyFileVersion()
+    Return New Version(v.Major, v.Minor, v.Build)
+  End Function
+
+End Module

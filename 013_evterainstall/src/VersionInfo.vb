@@ -1,0 +1,14 @@
+Imports System.Reflection
+
+Friend Module VersionInfo
+
+    Friend Const IsBeta As Boolean = False
+
+    Friend Function MyFileVersion() As Version
+        Return Assembly.GetExecutingAssembly().GetName().Version
+    End Function
+    Friend Function My3PartFileVersion() As Version
+        Dim v As Version = MyFileVersion()
+        Return New Version(v.Major, v.Minor, v.Build)
+    End Function
+End Module

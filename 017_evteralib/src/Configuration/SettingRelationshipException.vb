@@ -1,0 +1,84 @@
+Option Strict On
+Option Explicit On
+
+Imports System.Xml.XPath
+
+Namespace Configuration
+
+    ''' <summary>
+    ''' Raised when a setting names something, such as another entry, that does not exist.
+    ''' </summary>
+    Public Class SettingRelationshipException
+        Inherits Exception
+
+
+        Private _inFile As abstract_settings
+        Public Property InFile() As abstract_settings
+            Get
+                Return _inFile
+            End Get
+            Set(ByVal value As abstract_settings)
+                _inFile = value
+            End Set
+        End Property
+
+        Private _settingName As String
+        Public Property SettingName() As String
+            Get
+                Return _settingName
+            End Get
+            Set(ByVal value As String)
+                _settingName = value
+            End Set
+        End Property
+
+        Private _value As String
+        Public Property Value() As String
+            Get
+                Return _value
+            End Get
+            Set(ByVal value As String)
+                _value = value
+            End Set
+        End Property
+
+        Private _refersToSettingName As String
+        Public Property RefersToSettingName() As String
+            Get
+                Return _refersToSettingName
+            End Get
+            Set(ByVal value As String)
+                _refersToSettingName = value
+            End Set
+        End Property
+
+        Overrides ReadOnly Property Message() As String
+            Get
+                ' e.g. "Unexpected value (7) for group_id in …, refers to a group that doesn't
+                ' exist".
+                Dim m As String = String.Format("Unexpected value ({0}) for {1} in {2}, refers to a {3} that doesn't exist", _value, _settingName, _inFile, _refersToSettingName)
+                Return m
+            End Get
+        End Property
+
+        Public Sub New(ByVal inFile As abstract_settings, ByVal settingName As String, ByVal value As String, ByVal refersToSettingName As String)
+            ArgumentNullException.ThrowIfNull(inFile, NameOf(inFile))
+            ' ThrowIfNullOrEmpty raises ArgumentNullException for Nothing and ArgumentException
+            ' for an empty string.
+            ArgumentException.ThrowIfNullOrEmpty(settingName, NameOf(settingName))
+            ArgumentNullException.ThrowIfNull(value, NameOf(value))
+            ' Unlike the other setting exceptions, the name of the referenced setting is required
+            ' here.
+            ArgumentException.ThrowIfNullOrEmpty(refersToSettingName, NameOf(refersToSettingName))
+
+
+            _inFile = inFile
+            _settingName = settingName
+            _value = value
+            _refersToSettingName = refersToSettingName
+        End Sub
+
+
+    End Class
+
+End Namespace

@@ -29,7 +29,7 @@ Public Class Misc
     End Function
 
     Public Shared Sub SetTopMost(ByVal hWnd As IntPtr)
-        ArgumentNullException.ThrowIfNull(hWnd, NameOf(hWnd))
+        If CObj(hWnd) Is Nothing Then Throw New ArgumentNullException(NameOf(hWnd))
         ' The ignore flags keep the window's position and size, so only its Z order changes to
         ' topmost.
         Dim fail As Boolean = SetWindowPos(hWnd, New IntPtr(HWND_TOPMOST), 0, 0, 0, 0, SetWindowPosFlags.IgnoreMove Or SetWindowPosFlags.IgnoreResize) = False

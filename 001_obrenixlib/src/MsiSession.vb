@@ -89,12 +89,12 @@ Public Class MsiSession
         ' CustomActionData is split as "arguments|method", with the text before the first '|' as
         ' the arguments. For example, "/a 1|Install" gives the arguments "/a 1". With no '|', both
         ' fields get the whole string.
-        _customActionData = rawActionData.Split("|", StringSplitOptions.None).First
+        _customActionData = rawActionData.Split({"|"}, StringSplitOptions.None).First
 
         _arguments = StringHelper.ParseLikeACommandLine(_customActionData)
 
         ' The method name is the text after the last '|', so "/a 1|Install" gives "Install".
-        _methodName = rawActionData.Split("|", StringSplitOptions.None).Last
+        _methodName = rawActionData.Split({"|"}, StringSplitOptions.None).Last
     End Sub
 
     Public Function GetProperty(ByVal propertyName As String) As String

@@ -20,7 +20,7 @@ Public Module StringHelper
         If betweenQuotes Then _
         Throw New ArgumentException("contains mismatched quote ("")", "data")
         Dim parts As String() = sb.ToString().Split(
-            vbCr,
+            {vbCr},
             StringSplitOptions.RemoveEmptyEntries
         )
         Return parts

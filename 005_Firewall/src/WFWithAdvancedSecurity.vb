@@ -23,7 +23,7 @@ Class WFWithAdvancedSecurity
     ''' IsInstalled also checks the rule class; this constructor needs only FwPolicy2.
     ''' </summary>
     Public Sub New()
-        Dim mgrType As Type = Type.GetTypeFromProgID("HNetCfg.FwPolicy2", False)
+        Dim mgrType As Type = ProgIds.GetTypeFromProgID("HNetCfg.FwPolicy2", False)
 
         If mgrType Is Nothing Then
             Throw New InvalidOperationException("Not installed")
@@ -52,7 +52,7 @@ Class WFWithAdvancedSecurity
                     'Inbound traffic is blocked so we can't make changes that depend on inbound traffic.
                     Throw New InvalidOperationException("Changes will not take effect for the current profile because unsolicited inbound traffic is not allowed")
                 Case Else
-                    Dim fwname As Type = Type.GetTypeFromProgID("HNetCfg.FWRule", False)
+                    Dim fwname As Type = ProgIds.GetTypeFromProgID("HNetCfg.FWRule", False)
 
                     Dim rule As INetFwRule = Nothing
 
@@ -114,15 +114,15 @@ Class WFWithAdvancedSecurity
     End Sub
 
     ''' <summary>
-    ''' Both ProgIDs must be registered. Nothing is instantiated here.
+    ''' Both ProgIDs must be registered. Nothing is instantiated here on Windows.
     ''' </summary>
     Public Shared Function IsInstalled() As Boolean
-        Dim fwname As Type = Type.GetTypeFromProgID("HNetCfg.FwRule", False)
+        Dim fwname As Type = ProgIds.GetTypeFromProgID("HNetCfg.FwRule", False)
         If fwname Is Nothing Then
             Return False
         End If
 
-        Dim mgrType As Type = Type.GetTypeFromProgID("HNetCfg.FwPolicy2", False)
+        Dim mgrType As Type = ProgIds.GetTypeFromProgID("HNetCfg.FwPolicy2", False)
 
         If mgrType Is Nothing Then
             Return False

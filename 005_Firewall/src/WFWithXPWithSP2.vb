@@ -24,7 +24,7 @@ Class WFWithXPWithSP2
     ''' check them itself.
     ''' </summary>
     Public Sub New()
-        Dim mgrType As Type = Type.GetTypeFromProgID("HNetCfg.FwMgr", False)
+        Dim mgrType As Type = ProgIds.GetTypeFromProgID("HNetCfg.FwMgr", False)
 
         If mgrType Is Nothing Then
             Throw New InvalidOperationException("Not installed")
@@ -48,7 +48,7 @@ Class WFWithXPWithSP2
         ' Matching is by file, not by name. If the program is already authorized under any name,
         ' nothing changes and ruleName is unused.
         If Not HasAuthorisation(forFileName) Then
-            Dim typeApp As Type = Type.GetTypeFromProgID("HNetCfg.FwAuthorizedApplication", False)
+            Dim typeApp As Type = ProgIds.GetTypeFromProgID("HNetCfg.FwAuthorizedApplication", False)
 
             Dim app As INetFwAuthorizedApplication = Nothing
 
@@ -106,7 +106,7 @@ Class WFWithXPWithSP2
     End Sub
 
     Public Shared Function IsInstalled() As Boolean
-        Dim mgrType As Type = Type.GetTypeFromProgID("HNetCfg.FwMgr", False)
+        Dim mgrType As Type = ProgIds.GetTypeFromProgID("HNetCfg.FwMgr", False)
 
         If mgrType Is Nothing Then
             Return False

@@ -75,6 +75,8 @@ Public Class Form1
             Exit Sub
         End Try
 
+        ' Mono does not look a relative exe name up in WorkingDirectory, so it gets the full path.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then psiSSLGB.FileName = Path.Combine(psiSSLGB.WorkingDirectory, psiSSLGB.FileName)
         Dim sslgb As Process
         Try
             ' run EVTERA3 sslgbgui.exe with the same arguments as we got

@@ -1,0 +1,48 @@
+' Stand-in for GMap.NET.MapProviders (GMap.NET): the map providers and their list. The online
+' tile and geocoding services cannot be reached from here, so every geocoding request answers
+' GeoCoderStatusCode.ERROR and no point.
+
+Namespace MapProviders
+
+    Public MustInherit Class GMapProvider
+        Public Property MinZoom As Integer = 1
+        Public Property MaxZoom As Integer? = 17
+    End Class
+
+    Public Class OpenStreetMapProvider
+        Inherits GMapProvider
+        Implements GeocodingProvider
+
+        Friend Sub New()
+        End Sub
+
+        Public Function GetPoint(keywords As String, ByRef status As GeoCoderStatusCode) As PointLatLng? Implements GeocodingProvider.GetPoint
+            status = GeoCoderStatusCode.ERROR
+            Return Nothing
+        End Function
+    End Class
+
+    Public Class GoogleMapProvider
+        Inherits GMapProvider
+        Implements GeocodingProvider
+
+        Friend Sub New()
+        End Sub
+
+        Public Function GetPoint(keywords As String, ByRef status As GeoCoderStatusCode) As PointLatLng? Implements GeocodingProvider.GetPoint
+            status = GeoCoderStatusCode.ERROR
+            Return Nothing
+        End Function
+    End Class
+
+    ''' <summary>One shared instance of each provider, all of them in List.</summary>
+    Public NotInheritable Class GMapProviders
+        Public Shared ReadOnly OpenStreetMap As New OpenStreetMapProvider()
+        Public Shared ReadOnly GoogleMap As New GoogleMapProvider()
+        Public Shared ReadOnly List As New List(Of GMapProvider) From {OpenStreetMap, GoogleMap}
+
+        Private Sub New()
+        End Sub
+    End Class
+
+End Namespace

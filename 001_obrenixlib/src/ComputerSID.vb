@@ -7,10 +7,11 @@ Public Class ComputerSID
 
 	''' <summary>
 	''' Caches the objectSID of the first child of the local computer entry. With no children,
-	''' Nothing is returned and the lookup repeats next call.
+	''' Nothing is returned and the lookup repeats next call. Off Windows there is no ADSI WinNT://
+	''' provider and no Windows computer SID, so Nothing is returned.
 	''' </summary>
 	Public Shared Function Fetch() As SecurityIdentifier
-		If _cached Is Nothing Then
+		If _cached Is Nothing AndAlso Environment.OSVersion.Platform = PlatformID.Win32NT Then
 			Dim de As DirectoryEntry = New DirectoryEntry(String.Format("WinNT://{0},Computer", Environment.MachineName))
 
 			For Each child As DirectoryEntry In de.Children

@@ -31,6 +31,10 @@ Public Module Constants
         Return IO.Path.Combine(IO.Path.GetTempPath(), "evtera3CustomActions.txt")
     End Function
 
+    Public Function PathToMigrationLog() As String
+        Return IO.Path.Combine(IO.Path.GetTempPath(), "evtera3MigrationWarnings.txt")
+    End Function
+
     Public Function WellKnownPorts() As UShort()
         Return New UInt16() {999, 8080, 8081, 8082, 8083, 8084, 8085, 8086, 8087, 8088}
     End Function

@@ -33,7 +33,7 @@ Public Class CustomAlertKeyList
         End If
         ' StringSplitOptions.None keeps empty entries and spaces, e.g. "a,,b" gives three
         ' keys, the middle one empty.
-        Dim parts = s.Split(",", StringSplitOptions.None)
+        Dim parts = s.Split({","}, StringSplitOptions.None)
         Return New CustomAlertKeyList(parts)
     End Function
 

@@ -176,7 +176,7 @@ Public Class MyNetwork
             s.AppendFormat("IPv4Mask: {0}, ", intf.IPv4Mask)
             s.AppendFormat("Subnet: {0}, ", IPNetwork.Parse(net.ToString()))
         End If
-        s.AppendFormat("PrefixOrigin: {0}, ", intf.PrefixOrigin)
+        s.AppendFormat("PrefixOrigin: {0}, ", PrefixOriginOf(intf))
         s.AppendFormat("IsDnsEligible: {0}, ", intf.IsDnsEligible)
         s.AppendFormat("IsTransient: {0}", intf.IsTransient)
         Return s.ToString()
@@ -507,8 +507,8 @@ Public Class MyNetwork
         props = nic.GetIPProperties
         hasIPv4Gateway = props.GatewayAddresses.Any(Function(g) g.Address.AddressFamily = AddressFamily.InterNetwork)
         isPrivateAddress = IsPrivateIpv4(inf.Address)
-        isDhcp = inf.PrefixOrigin = PrefixOrigin.Dhcp
-        isManual = inf.PrefixOrigin = PrefixOrigin.Manual
+        isDhcp = PrefixOriginOf(inf) = PrefixOrigin.Dhcp
+        isManual = PrefixOriginOf(inf) = PrefixOrigin.Manual
         isDnsEligible = inf.IsDnsEligible
         isNonTransient = Not inf.IsTransient
 
@@ -519,8 +519,19 @@ Public Class MyNetwork
         If isDnsEligible Then total += 10
         If isNonTransient Then total += 5
 
-        breakdown = $"HasIPv4Gateway={hasIPv4Gateway}; IsPrivateIPv4={isPrivateAddress}; PrefixOrigin={inf.PrefixOrigin}; IsDnsEligible={isDnsEligible}; IsTransient={inf.IsTransient}"
+        breakdown = $"HasIPv4Gateway={hasIPv4Gateway}; IsPrivateIPv4={isPrivateAddress}; PrefixOrigin={PrefixOriginOf(inf)}; IsDnsEligible={isDnsEligible}; IsTransient={inf.IsTransient}"
         Return total
+    End Function
+
+    ''' <summary>
+    ''' Mono does not implement PrefixOrigin; there it counts as Other.
+    ''' </summary>
+    Private Shared Function PrefixOriginOf(inf As UnicastIPAddressInformation) As PrefixOrigin
+        Try
+            Return inf.PrefixOrigin
+        Catch ex As NotImplementedException
+            Return PrefixOrigin.Other
+        End Try
     End Function
 
     Private Shared Function IsPrivateIpv4(address As IPAddress) As Boolean

@@ -56,7 +56,7 @@ Public Class StationList
     ''' <returns></returns>
     Public Function CopyForEnum() As StationList
         Dim result As New StationList
-        For Each item In Me
+        For Each item As KeyValuePair(Of Net.NetworkInformation.PhysicalAddress, Station) In Me
             ' capture the value:
             result.Add(item.Key, item.Value.Clone())
         Next
@@ -72,7 +72,7 @@ Public Class StationList
     Public Function CopyForEnum(ByVal aSubnet As LukeSkywalker.IPNetwork.IPNetwork) As StationList
         If IsNothing(aSubnet) Then Throw New ArgumentNullException("aSubnet")
         Dim result As New StationList
-        For Each item In Me
+        For Each item As KeyValuePair(Of Net.NetworkInformation.PhysicalAddress, Station) In Me
             ' capture the value:
             If LukeSkywalker.IPNetwork.IPNetwork.Contains(aSubnet, item.Value.IP) Then _
                 result.Add(item.Key, item.Value.Clone())
@@ -264,7 +264,7 @@ Public Class StationList
     ''' <returns></returns>
     Public Function Addresses() As List(Of IPAddress)
         Dim result As New List(Of IPAddress)
-        For Each item In Me.Values
+        For Each item As Station In Me.Values
             result.Add(item.IP)
         Next
         Return result
@@ -281,7 +281,7 @@ Public Class StationList
     Public Function AddressesInSubnet(ByVal subnetAddress As LukeSkywalker.IPNetwork.IPNetwork) As List(Of IPAddress)
         If IsNothing(subnetAddress) Then Throw New ArgumentNullException("subnetAddress")
         Dim result As New List(Of IPAddress)
-        For Each item In Me.Values
+        For Each item As Station In Me.Values
             If LukeSkywalker.IPNetwork.IPNetwork.Contains(subnetAddress, item.IP) Then
                 result.Add(item.IP)
             End If
@@ -298,7 +298,7 @@ Public Class StationList
     Public Function InSubnet(ByVal subnetAddress As LukeSkywalker.IPNetwork.IPNetwork) As StationList
         If IsNothing(subnetAddress) Then Throw New ArgumentNullException("subnetAddress")
         Dim result As New StationList
-        For Each item In Me.Values
+        For Each item As Station In Me.Values
             If LukeSkywalker.IPNetwork.IPNetwork.Contains(subnetAddress, item.IP) Then
                 result.Add(item.ID, item)
             End If

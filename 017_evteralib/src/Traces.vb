@@ -13,7 +13,7 @@ Public Class Traces
             .LogFileCreationSchedule = Logging.LogFileCreationScheduleOption.Daily
             .MaxFileSize = 52428800
             .Location = Logging.LogFileLocation.Custom
-            If Environment.IsPrivilegedProcess Then
+            If New Security.Principal.WindowsPrincipal(Security.Principal.WindowsIdentity.GetCurrent()).IsInRole(Security.Principal.WindowsBuiltInRole.Administrator) Then
                 .CustomLocation = MyFolders.ApplicationLogs
             Else
                 .CustomLocation = MyFolders.UserLogs

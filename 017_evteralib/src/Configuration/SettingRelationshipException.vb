@@ -62,14 +62,14 @@ Namespace Configuration
         End Property
 
         Public Sub New(ByVal inFile As abstract_settings, ByVal settingName As String, ByVal value As String, ByVal refersToSettingName As String)
-            ArgumentNullException.ThrowIfNull(inFile, NameOf(inFile))
-            ' ThrowIfNullOrEmpty raises ArgumentNullException for Nothing and ArgumentException
+            If inFile Is Nothing Then Throw New ArgumentNullException(NameOf(inFile))
+            ' This raises ArgumentNullException for Nothing and ArgumentException
             ' for an empty string.
-            ArgumentException.ThrowIfNullOrEmpty(settingName, NameOf(settingName))
-            ArgumentNullException.ThrowIfNull(value, NameOf(value))
+            If String.IsNullOrEmpty(settingName) Then Throw If(settingName Is Nothing, New ArgumentNullException(NameOf(settingName)), New ArgumentException("The value cannot be an empty string.", NameOf(settingName)))
+            If value Is Nothing Then Throw New ArgumentNullException(NameOf(value))
             ' Unlike the other setting exceptions, the name of the referenced setting is required
             ' here.
-            ArgumentException.ThrowIfNullOrEmpty(refersToSettingName, NameOf(refersToSettingName))
+            If String.IsNullOrEmpty(refersToSettingName) Then Throw If(refersToSettingName Is Nothing, New ArgumentNullException(NameOf(refersToSettingName)), New ArgumentException("The value cannot be an empty string.", NameOf(refersToSettingName)))
 
 
             _inFile = inFile

@@ -831,8 +831,8 @@ Namespace Configuration
 					nav As XPathNavigator,
 			 listElementName As String
 		) As Boolean
-			ArgumentNullException.ThrowIfNull(nav, NameOf(nav))
-			ArgumentException.ThrowIfNullOrEmpty(listElementName, NameOf(listElementName))
+			If nav Is Nothing Then Throw New ArgumentNullException(NameOf(nav))
+			If String.IsNullOrEmpty(listElementName) Then Throw If(listElementName Is Nothing, New ArgumentNullException(NameOf(listElementName)), New ArgumentException("The value cannot be an empty string.", NameOf(listElementName)))
 
 			Return nav.SelectSingleNode(listElementName) IsNot Nothing
 		End Function
@@ -841,8 +841,8 @@ Namespace Configuration
 					nav As XPathNavigator,
 			 listEntryType As Type
 		) As Boolean
-			ArgumentNullException.ThrowIfNull(nav, NameOf(nav))
-			ArgumentNullException.ThrowIfNull(listEntryType, NameOf(listEntryType))
+			If nav Is Nothing Then Throw New ArgumentNullException(NameOf(nav))
+			If listEntryType Is Nothing Then Throw New ArgumentNullException(NameOf(listEntryType))
 
 			' Uses the same "<TypeName>_list" naming as FetchList, PutList and DeleteList.
 			Return ListExists(nav, $"{listEntryType.Name}_list")
@@ -954,8 +954,8 @@ Namespace Configuration
 			 nav As XPathNavigator,
 			 listElementName As String
 		)
-			ArgumentNullException.ThrowIfNull(nav, NameOf(nav))
-			ArgumentException.ThrowIfNullOrEmpty(listElementName, NameOf(listElementName))
+			If nav Is Nothing Then Throw New ArgumentNullException(NameOf(nav))
+			If String.IsNullOrEmpty(listElementName) Then Throw If(listElementName Is Nothing, New ArgumentNullException(NameOf(listElementName)), New ArgumentException("The value cannot be an empty string.", NameOf(listElementName)))
 
 			Dim list As XPathNavigator = nav.SelectSingleNode(listElementName)
 			' A missing list is not an error; nothing happens.
@@ -967,8 +967,8 @@ Namespace Configuration
 			 nav As XPathNavigator,
 			 listEntryType As Type
 		)
-			ArgumentNullException.ThrowIfNull(nav, NameOf(nav))
-			ArgumentNullException.ThrowIfNull(listEntryType, NameOf(listEntryType))
+			If nav Is Nothing Then Throw New ArgumentNullException(NameOf(nav))
+			If listEntryType Is Nothing Then Throw New ArgumentNullException(NameOf(listEntryType))
 
 			DeleteList(nav, $"{listEntryType.Name}_list")
 		End Sub

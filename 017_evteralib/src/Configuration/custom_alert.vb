@@ -140,7 +140,7 @@ Namespace Configuration
         Private Shared Function GetTipSource(t As String) As SourceOfTip
             ' A tip set to Nothing makes both SourceOf properties throw, rather than mapping to
             ' None.
-            ArgumentNullException.ThrowIfNull(t, "t")
+            If t Is Nothing Then Throw New ArgumentNullException("t")
             If t = SUPPRESS Then
                 Return SourceOfTip.None
             ElseIf t = RESOURCEFILE Then

@@ -10,7 +10,7 @@ Namespace Configuration
 
         Public Sub New(enumerable As IEnumerable(Of KeyValuePair(Of String, custom_alert)))
             ' ToDictionary throws on duplicate keys before the sorted dictionary is filled.
-            MyBase.New(enumerable.ToDictionary(Of String, custom_alert)())
+            MyBase.New(enumerable.ToDictionary(Function(pair) pair.Key, Function(pair) pair.Value))
         End Sub
 
         Public Function ArraySequencedForDisplay() As custom_alert()

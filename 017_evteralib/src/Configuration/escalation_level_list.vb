@@ -13,7 +13,7 @@ Namespace Configuration
         ''' </summary>
         Public Function ToAlgorithmStringSingleLine() As String
             Dim items = New List(Of String)
-            For Each item In Me
+            For Each item As escalation_level In Me
                 Dim escalationGroups = If(item.TargetGroups?.Count > 0, item.TargetGroups.ToString, "None")
                 items.Add(String.Format("tell [{0}]", escalationGroups))
 

@@ -41,7 +41,7 @@ Namespace IPM
                 Throw New ArgumentNullException("msg")
             End If
 
-            Dim parts() As String = msgIn.Split(SepChar, StringSplitOptions.None)
+            Dim parts() As String = msgIn.Split({SepChar}, StringSplitOptions.None)
             If parts.Length < 2 Then
                 Throw New FormatException(String.Format("msgIn should contain minimum 2 parts separated by {0}", SepChar))
             End If

@@ -48,14 +48,14 @@ Namespace LocationSense
         ''' the hotkey cannot be registered.
         ''' </summary>
         Public Sub Setup(params As Dictionary(Of String, String)) Implements ISensor.Setup
-            ArgumentNullException.ThrowIfNull(params, "params")
+            If params Is Nothing Then Throw New ArgumentNullException("params")
 
             If Not params.ContainsKey("key") Then
                 Throw New ArgumentException("Parameter 'key' is required")
             End If
 
             Dim key As Keys
-            If Not [Enum].TryParse(GetType(Keys), params("key"), key) Then
+            If Not [Enum].TryParse(params("key"), key) Then
                 Throw New ArgumentException("Could not parse 'key'")
             End If
 

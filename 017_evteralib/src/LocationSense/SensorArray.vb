@@ -101,7 +101,7 @@ Namespace LocationSense
         End Sub
 
         Public Sub Start(sensorsToActivate As List(Of ISensor))
-            ArgumentNullException.ThrowIfNull(sensorsToActivate, "sensorsToActivate")
+            If sensorsToActivate Is Nothing Then Throw New ArgumentNullException("sensorsToActivate")
 
             If _isStarted Then
                 Throw New InvalidOperationException("Monitoring is already started")

@@ -42,7 +42,7 @@ Public Class TimeElapsed
     End Sub
 
     Public Sub Setup(params As Dictionary(Of String, String)) Implements ISensor.Setup
-        ArgumentNullException.ThrowIfNull(params, NameOf(params))
+        If params Is Nothing Then Throw New ArgumentNullException(NameOf(params))
         If Not params.ContainsKey("starting_value_milliseconds") Then
             Throw New ArgumentException("Parameter 'starting_value_milliseconds' is required.")
         End If

@@ -45,7 +45,7 @@ Namespace IPM.Message
         ''' Always reports success with "OK"; the mode state comes from the controller.
         ''' </summary>
         Public Shared Function Prepare(Mode As ModeController) As AckSetMode
-            ArgumentNullException.ThrowIfNull(Mode, NameOf(Mode))
+            If Mode Is Nothing Then Throw New ArgumentNullException(NameOf(Mode))
 
             Dim ret As New AckSetMode
             ret.Success = True

@@ -176,7 +176,16 @@ Namespace Configuration
         End Sub
 
         Protected Overrides Sub Persist(nav As XPathNavigator)
-            Throw New NotImplementedException()
+            If nav Is Nothing Then Throw New ArgumentNullException("nav")
+
+            Put(nav, "api", _api)
+            Put(nav, "dev_aids", CStr(_devAids))
+            Put(nav, "download_site_configuration_from", _downloadSiteConfigurationFrom)
+            Put(nav, "download_licence_from", _downloadLicenceFrom)
+            Put(nav, "trust_self_signed_certificates", CStr(_trustSelfSignedCertificates))
+            Put(nav, "my_evtera_dot_com", _myEVTERADotCom)
+            Put(nav, "my_evtera_dot_com_encryption_key", _myEvteraDotComEncryptionKey)
+            Put(nav, "my_evtera_dot_com_encryption_iv", _myEvteraDotComEncryptionIV)
         End Sub
 
         Public Sub New()

@@ -3,9 +3,6 @@ Imports obrenix.lib
 
 ' Encapsulates a LocationName as string (constant on object creation)
 Public Class LocationName
-    ''' <summary>
-    ''' The constructor assigns this field directly. Only the Value setter recomputes the hash.
-    ''' </summary>
     Private _value As String
     Private _hashCode As Integer = 0
 
@@ -37,6 +34,7 @@ Public Class LocationName
     ' Encapsulates a LocationName as string (constant on object creation)
     Public Sub New(ByVal value As String)
         _value = value
+        RecalculateHashCode()
     End Sub
 
     ''' <summary>

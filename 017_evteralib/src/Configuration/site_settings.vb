@@ -210,7 +210,7 @@ Namespace Configuration
         ' IsSubclassOf is False for GMapProvider itself, so only derived types pass and the base
         ' type is rejected.
         If Not value.IsSubclassOf(GetType(GMapProvider)) Then
-          Throw New SettingOutOfRangeException(Me, "map_provider", value.FullName, "A type that inherits from {0}")
+          Throw New SettingOutOfRangeException(Me, "map_provider", value.FullName, String.Format("A type that inherits from {0}", GetType(GMapProvider).FullName))
         End If
         _mapProvider = value
       End Set

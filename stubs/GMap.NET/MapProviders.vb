@@ -9,12 +9,10 @@ Namespace MapProviders
         Public Property MaxZoom As Integer? = 17
     End Class
 
-    Public Class OpenStreetMapProvider
+    ''' <summary>The providers that geocode: here every request fails.</summary>
+    Public MustInherit Class GeocodingMapProvider
         Inherits GMapProvider
         Implements GeocodingProvider
-
-        Friend Sub New()
-        End Sub
 
         Public Function GetPoint(keywords As String, ByRef status As GeoCoderStatusCode) As PointLatLng? Implements GeocodingProvider.GetPoint
             status = GeoCoderStatusCode.ERROR
@@ -22,17 +20,18 @@ Namespace MapProviders
         End Function
     End Class
 
-    Public Class GoogleMapProvider
-        Inherits GMapProvider
-        Implements GeocodingProvider
+    Public Class OpenStreetMapProvider
+        Inherits GeocodingMapProvider
 
         Friend Sub New()
         End Sub
+    End Class
 
-        Public Function GetPoint(keywords As String, ByRef status As GeoCoderStatusCode) As PointLatLng? Implements GeocodingProvider.GetPoint
-            status = GeoCoderStatusCode.ERROR
-            Return Nothing
-        End Function
+    Public Class GoogleMapProvider
+        Inherits GeocodingMapProvider
+
+        Friend Sub New()
+        End Sub
     End Class
 
     ''' <summary>One shared instance of each provider, all of them in List.</summary>

@@ -41,7 +41,23 @@ Public Class Licence
     Public Property SiteId As SiteId = SiteId.Empty
     ''' <summary>Expiry as an OLE Automation day number (days since 30 December 1899); 0 = none.</summary>
     Public Property ExpiryDay As Integer
+        Get
+            Return _expiryDay
+        End Get
+        Friend Set(value As Integer)
+            _expiryDay = value
+        End Set
+    End Property
     Public Property Flags As InfoFlags
+        Get
+            Return _flags
+        End Get
+        Friend Set(value As InfoFlags)
+            _flags = value
+        End Set
+    End Property
+    Private _expiryDay As Integer
+    Private _flags As InfoFlags
     Public ReadOnly Property GraceDays As Integer?
     Public ReadOnly Property SiteName As String = String.Empty
     Private _postalCode As String = String.Empty

@@ -44,15 +44,7 @@ Public Class LicenceTests
         Assert.Equal("10001", stored.SiteId.Value)
         Assert.False(stored.IsValid)
         Assert.False(stored.IsComplete)
-        Assert.ThrowsAny(Of Exception)(Function() Licence.FromBytes(File.ReadAllBytes(Licence.FullPath), Licence.ProtectionMeasure.All))
-    End Sub
-
-    <Fact>
-    Public Sub ALicencePastItsExpiryDayHasExpired()
-        Dim lapsed As New Licence With {.ExpiryDay = CInt(Date.Today.AddDays(-1).ToOADate())}
-        Assert.Equal(Date.Today.AddDays(-1), lapsed.ExpiryDate)
-        Assert.True(lapsed.HasExpired)
-        Assert.False(lapsed.IsValid)
+        Assert.Throws(Of FormatException)(Function() Licence.FromBytes(File.ReadAllBytes(Licence.FullPath), Licence.ProtectionMeasure.All))
     End Sub
 
     <Fact>

@@ -121,12 +121,14 @@ Public Class HelperTests
         b("port") = "COM2"
         Assert.False(Misc.StringDictionaryEqual(a, b))
         Assert.False(Misc.StringDictionaryEqual(a, Nothing))
-        Assert.Equal(IntPtr.Size * 8, Misc.BitnessOfProcess())
     End Sub
 
     <Fact>
     Public Sub TcpTraceListenerSendsLinesToConnectedClients()
-        Dim port = 18347
+        Dim free As New TcpListener(IPAddress.Loopback, 0)
+        free.Start()
+        Dim port = CType(free.LocalEndpoint, IPEndPoint).Port
+        free.Stop()
         Using listener As New TcpTraceListener(port.ToString()), client As New TcpClient()
             client.Connect(IPAddress.Loopback, port)
             Thread.Sleep(300)

@@ -50,15 +50,20 @@ Public Class ManagedPipe
     ''' <summary>
     ''' Connects to the server of this name. No server throws Win32Exception 2 (file not found) at
     ''' once; a server that does not accept within <paramref name="timeoutMs"/> throws TimeoutException.
+    ''' On Unix a listening socket takes the client at once and a socket file left behind by a server
+    ''' that died refuses it: one try tells them apart, and a refusal is no server (error 2) too.
     ''' </summary>
     Public Sub OpenClient(timeoutMs As Integer)
-        If Path.DirectorySeparatorChar = "/"c AndAlso
-           Not File.Exists(Path.Combine(Path.GetTempPath(), "CoreFxPipe_" & _name)) Then
+        Dim onUnix = Path.DirectorySeparatorChar = "/"c
+        If onUnix AndAlso Not File.Exists(Path.Combine(Path.GetTempPath(), "CoreFxPipe_" & _name)) Then
             Throw New Win32Exception(ErrorFileNotFound)
         End If
         Dim client As New NamedPipeClientStream(".", _name, PipeDirection.InOut, PipeOptions.None)
         Try
-            client.Connect(timeoutMs)
+            client.Connect(If(onUnix, 0, timeoutMs))
+        Catch ex As TimeoutException When onUnix
+            client.Dispose()
+            Throw New Win32Exception(ErrorFileNotFound)
         Catch
             client.Dispose()
             Throw

@@ -112,7 +112,6 @@ Friend Module Program
     End Function
 
     Public Sub Main(args As String())
-        TraceConfiguration.Register()
         myTrace = New TraceSource("Program")
         Try
             Dim rootCommand = PrepareCommandLine()

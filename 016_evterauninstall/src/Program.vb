@@ -40,7 +40,6 @@ Module Program
     End Function
 
     Sub Main(args As String())
-        TraceConfiguration.Register()
         myTrace = New TraceSource("Program")
         ' Listeners are set up before the first trace, so the version line reaches the shared log.
         evtera.lib.Traces.finishSetupOfSharedListeners(myTrace.Listeners)

@@ -26,8 +26,9 @@ Public Class MyEventLogInstaller
 
         Dim assemblyPath As String = Assembly.GetExecutingAssembly().Location
 
-        ' No category resource is registered for this source.
-        myEventLogInstaller.CategoryCount = 0
+        ' No category resource is registered for this source. (Mono's EventLogInstaller throws
+        ' NotImplementedException on CategoryCount; 0 is its default.)
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then myEventLogInstaller.CategoryCount = 0
 
         ' Specify the .dll file that contains the message resource strings
         myEventLogInstaller.MessageResourceFile = Path.Combine(Path.GetDirectoryName(assemblyPath), "lgbeventlogmsgs.dll")
@@ -59,7 +60,8 @@ Public Class MyEventLogInstaller
         Dim evteraLog As New EventLog("EVTERA")
         ' This runs after the log has been created by the install. With OverwriteAsNeeded, the
         ' retention-days argument of 0 is ignored.
-        evteraLog.ModifyOverflowPolicy(OverflowAction.OverwriteAsNeeded, 0)
+        ' Mono's event logs have no overflow policy (NotSupportedException).
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then evteraLog.ModifyOverflowPolicy(OverflowAction.OverwriteAsNeeded, 0)
         MyBase.OnAfterInstall(savedState)
     End Sub
 

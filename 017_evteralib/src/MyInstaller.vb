@@ -69,6 +69,8 @@ Imports obrenix.lib
         ByVal rights As FileSystemRights, _
         ByVal controlType As AccessControlType)
 
+        ' Mono has no file ACLs; off Windows the data folder is the user's own.
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return
         ' Get a FileSecurity object that represents the 
         ' current security settings.
         Dim fSecurity As FileSecurity = _

@@ -11,6 +11,8 @@ Namespace InstallerCustomAction
 
         Private Shared Sub AddFileSecurity(ByVal fileName As String, ByVal identity As IdentityReference, ByVal rights As FileSystemRights,
                                     ByVal controlType As AccessControlType)
+            ' Mono has no file ACLs; off Windows the data folder is the user's own.
+            If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return
             ' Get a FileSecurity object that represents the
             ' current security settings.
             Dim fInfo As New FileInfo(fileName)

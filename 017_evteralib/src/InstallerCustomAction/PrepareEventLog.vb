@@ -60,7 +60,8 @@ Public Class PrepareEventLog
             Dim logMgr As New EventLog("EVTERA")
             ' When the log is full, the oldest entries are overwritten. The retention of 0 days
             ' only matters for OverwriteOlder.
-            logMgr.ModifyOverflowPolicy(OverflowAction.OverwriteAsNeeded, 0)
+            ' Mono's event logs have no overflow policy (NotSupportedException).
+            If Environment.OSVersion.Platform = PlatformID.Win32NT Then logMgr.ModifyOverflowPolicy(OverflowAction.OverwriteAsNeeded, 0)
             myTrace.TraceInformation("Modified OverflowAction of event log {0}", "EVTERA")
 
             Return 0

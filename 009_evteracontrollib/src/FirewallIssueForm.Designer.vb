@@ -58,7 +58,7 @@ Partial Class FirewallIssueForm
         ' ContinueBtn
         ' 
         ContinueBtn.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
-        ContinueBtn.DialogResult = DialogResult.Continue
+        ContinueBtn.DialogResult = DialogResult.OK
         ContinueBtn.Location = New Point(479, 108)
         ContinueBtn.Margin = New Padding(5, 3, 5, 3)
         ContinueBtn.Name = "ContinueBtn"

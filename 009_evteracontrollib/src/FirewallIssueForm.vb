@@ -7,7 +7,7 @@ Public Class FirewallIssueForm
     ''' first.
     ''' </summary>
     Private Sub MainForm_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        If Me.DialogResult = DialogResult.Continue Then
+        If Me.DialogResult = DialogResult.OK Then
             Return
         End If
 

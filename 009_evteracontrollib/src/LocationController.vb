@@ -228,7 +228,7 @@ Public Class LocationController
   ''' Throws when the id is blank or is not among the site's EscalationPaths.
   ''' </summary>
   Private Function The2025AndBeyondApproachToEscalationLevels(escalationPathId As String) As evtera.[lib].Configuration.escalation_level_list
-    ArgumentException.ThrowIfNullOrEmpty(escalationPathId, NameOf(escalationPathId))
+    If String.IsNullOrEmpty(escalationPathId) Then Throw If(escalationPathId Is Nothing, New ArgumentNullException(NameOf(escalationPathId)), New ArgumentException("The value cannot be an empty string.", NameOf(escalationPathId)))
 
     With evtera.[lib].Configuration.site_settings.Fetch()
 
@@ -248,7 +248,7 @@ Public Class LocationController
   ''' </summary>
   Public Function EscalationLevelsFor(customAlert As evtera.[lib].Configuration.custom_alert) As evtera.[lib].Configuration.escalation_level_list
 
-    ArgumentNullException.ThrowIfNull(customAlert, NameOf(customAlert))
+    If customAlert Is Nothing Then Throw New ArgumentNullException(NameOf(customAlert))
 
     With evtera.[lib].Configuration.site_settings.Fetch
       If Not .Groups.ContainsKey(_groupId) Then
@@ -262,7 +262,7 @@ Public Class LocationController
         End If
 
         ' When several whens list the same key, the first one wins.
-        Dim w As evtera.[lib].Configuration.[when] = .Whens.FirstOrDefault(Function(x) x.Keys.Contains(customAlert.Key), Nothing)
+        Dim w As evtera.[lib].Configuration.[when] = .Whens.FirstOrDefault(Function(x) x.Keys.Contains(customAlert.Key))
         If w Is Nothing Then
           Throw New Exception(String.Format("No config for alert type {0} for group {1}", customAlert.Key, _groupId))
         End If
@@ -294,7 +294,7 @@ Public Class LocationController
     ' Load in the shared site location settings
     If evtera.[lib].Configuration.site_settings.Fetch.Hosts.ContainsKey(forHostName) Then
       competingSettings = evtera.[lib].Configuration.site_settings.Fetch.Hosts(forHostName).Clone
-      competingSettings.Provenance = evtera.[lib].Misc.ConfigSettingProvenance.SiteSettingsFile
+      competingSettings.Provenance = evtera.[lib].Misc.ConfigSettingProvenance.Site
     End If
 
 
@@ -303,7 +303,7 @@ Public Class LocationController
       candidateSettings = evtera.[lib].Configuration.station_settings.Fetch.Hosts(forHostName)
       If competingSettings Is Nothing Then
         competingSettings = candidateSettings.Clone
-        competingSettings.Provenance = evtera.[lib].Misc.ConfigSettingProvenance.StationSettingsFile
+        competingSettings.Provenance = evtera.[lib].Misc.ConfigSettingProvenance.Station
       Else
         competingSettings.SetLocationsWhereUsed(candidateSettings.AtLocations)
       End If
@@ -325,7 +325,7 @@ Public Class LocationController
 
       ' Assume that if Portability Mode is set to "Static" of if the user gave us a -d* parameter
       ' then we can safely assume that this is the user's computer.
-      If (_host.Portability = evtera.[lib].Misc.PortabilityModes.Static) AndAlso (String.IsNullOrEmpty(_locationName) = False) Then
+      If (_host.Portability = evtera.[lib].Misc.PortabilityModes.Fixed) AndAlso (String.IsNullOrEmpty(_locationName) = False) Then
         _safelyAssumed = True
       End If
 
@@ -344,7 +344,7 @@ Public Class LocationController
   ''' ChangeLocation may narrow it later.
   ''' </summary>
   Private Sub Initialise(rememberChangeOfLocation As Boolean, forHostName As String)
-    ArgumentException.ThrowIfNullOrEmpty(forHostName, NameOf(forHostName))
+    If String.IsNullOrEmpty(forHostName) Then Throw If(forHostName Is Nothing, New ArgumentNullException(NameOf(forHostName)), New ArgumentException("The value cannot be an empty string.", NameOf(forHostName)))
     _persistChangeOfLocation = rememberChangeOfLocation
     With evtera.[lib].Configuration.site_settings.Fetch
       _customAlertsICanRaise = .customAlertsList

@@ -146,7 +146,7 @@ Public Class MapForm
    ''' Left and Bottom are in the parent's client coordinates, so the control must have a Parent.
    ''' The form's top-left lands just under the control's bottom-left.
    ''' </summary>
-   Public Sub AlignTo(ByVal control As Control)
+   Public Sub AlignTo(ByVal control As System.Windows.Forms.Control)
       Dim screenLocation As New Point(control.Left, control.Bottom)
       screenLocation = control.Parent.PointToScreen(screenLocation)
       Me.Location = screenLocation
@@ -299,7 +299,7 @@ Public Class MapForm
          Return
       End If
 
-      Dim newMarker As GMarkerGoogle = NewMarker(type)
+      Dim newMarker As GMarkerGoogle = Me.NewMarker(type)
       newMarker.Tag = idTag
       newMarker.Position = position
       newMarker.ToolTipText = locationNameText

@@ -381,13 +381,13 @@ Public Class ReportEmergencyV2Form
     End Sub
 
     Private Sub DoAttendEmergency(which As Emergency)
-        Dim x As Message.AttendingEmergency
+        Dim x As IPM.Message.AttendingEmergency
 
         ' This is set before sending so that returning from the screensaver does not restart the
         ' alarm and closing no longer asks for confirmation.
         _someoneIsResponding = True
 
-        x = Message.AttendingEmergency.Prepare(which.ID,
+        x = IPM.Message.AttendingEmergency.Prepare(which.ID,
                                                    which.CategoryName,
                                                    which.RaisedAtStationId,
                                                    which.RaisedBySessionId,
@@ -453,7 +453,7 @@ Public Class ReportEmergencyV2Form
     Private Function GetLatestColleagueList() As ColleagueList
         Dim theResponse As ColleagueList
 
-        Dim e As New MessageToSendEventArgs With {.ToSend = Message.GetColleagueList.Prepare}
+        Dim e As New MessageToSendEventArgs With {.ToSend = IPM.Message.GetColleagueList.Prepare}
 
         RaiseEvent OnMessageToSend(Me, e)
 
@@ -466,7 +466,7 @@ Public Class ReportEmergencyV2Form
         End If
 
         ' Any reply of another message type throws InvalidCastException here.
-        theResponse = CType(e.Response, Message.AckGetColleagueList).Colleagues
+        theResponse = CType(e.Response, IPM.Message.AckGetColleagueList).Colleagues
 
         Return theResponse
     End Function

@@ -39,7 +39,7 @@ Public Class ResizablePanicButton
 
       ' The animation restarts only on entry to Activating. Setting Activating again keeps the
       ' current stage.
-      If value = Phases.Activating And oldPhase <> Phases.Activating Then ResetAnimation()
+      If value = Phases.Raised And oldPhase <> Phases.Raised Then ResetAnimation()
       RefreshAppearance()
 
       ' This is raised after the appearance is refreshed and only on a real change, so handlers
@@ -213,7 +213,7 @@ Public Class ResizablePanicButton
 
     ' The overlay is drawn only for Activating with colleagues and for OperationEnded. Other
     ' phases that pass this test only get the tooltip.
-    If (_phase = Phases.Activating AndAlso _heartCount > 0) OrElse (_phase <> Phases.Attending AndAlso _phase <> Phases.Activating) Then
+    If (_phase = Phases.Raised AndAlso _heartCount > 0) OrElse (_phase <> Phases.Responding AndAlso _phase <> Phases.Raised) Then
       If _customAlert IsNot Nothing Then
         Try
           Dim rm As New System.Resources.ResourceManager("evtera.control.lib.nonlocalisable", GetType(ResizablePanicButton).Assembly)
@@ -246,12 +246,12 @@ Public Class ResizablePanicButton
                                                h)
 
             Select Case _phase
-              Case Phases.OperationEnded : If _heartCount > 0 Then
+              Case Phases.AllClear : If _heartCount > 0 Then
                                              DrawAlertTypeImageWithColor(e.Graphics, alertRectangle, image, Color.DarkGreen)
                                            Else
                                              DrawAlertTypeImageWithColor(e.Graphics, alertRectangle, image, Color.Gray)
                                            End If
-              Case Phases.Activating : If _heartCount > 0 Then
+              Case Phases.Raised : If _heartCount > 0 Then
                                          DrawAlertTypeImageWithColor(e.Graphics, alertRectangle, image, Color.DarkRed)
                                        End If
             End Select
@@ -313,7 +313,7 @@ Public Class ResizablePanicButton
         PictureButton1.DoubleClickEnabled = False
       Case OperationalStates.Good
         Select Case _phase
-          Case Emergency.Phases.Activating
+          Case Emergency.Phases.Raised
             If _heartCount <= 0 Then
               Select Case _activationAnimationStage
                 Case 0 : PictureButton1.DownImage = My.Resources.nonlocalisable.activatestage1
@@ -329,12 +329,12 @@ Public Class ResizablePanicButton
 
             Me.PictureButton1.State = PushState.Down
             PictureButton1.DoubleClickEnabled = True
-          Case Emergency.Phases.Attending
+          Case Emergency.Phases.Responding
             PictureButton1.DownImage = My.Resources.nonlocalisable.smiley
             PictureButton1.State = PushState.Down
             SetToolTip(My.Resources.localisable.PanicButton_AttendingState_Tooltip)
             PictureButton1.DoubleClickEnabled = False
-          Case Emergency.Phases.OperationEnded
+          Case Emergency.Phases.AllClear
             ' An indeterminate count leaves the current up image and tooltip as they are.
             If _heartCount = INDETERMINATE Then
             ElseIf _heartCount <= 0 Then

@@ -10,7 +10,7 @@ Public Class Sound
         If category = "System-Defined" Then Return "default"
         ' The prefix is removed case-insensitively, so "CustomAlert.Fire" becomes "Fire" and then
         ' Fire.wav.
-        Return category.Replace("customalert.", "", StringComparison.InvariantCultureIgnoreCase)
+        Return Strings.Replace(category, "customalert.", "", Compare:=CompareMethod.Text)
     End Function
     Public Shared Function PlayerFor(forCategory As String) As System.Media.SoundPlayer
         Dim Path As String

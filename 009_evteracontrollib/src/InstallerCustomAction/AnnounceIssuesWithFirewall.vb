@@ -22,7 +22,7 @@ Public Class AnnounceIssuesWithFirewall
 
             ' Only the log file's existence is checked. If it is absent, no dialog is shown and
             ' installation continues.
-            Dim userchoice As DialogResult = DialogResult.Continue
+            Dim userchoice As DialogResult = DialogResult.OK
             If File.Exists(issueLogFileName) Then
 
                 Using issueForm As New FirewallIssueForm

@@ -28,7 +28,7 @@ Public Class PrepareLocation
     ' Potentially merging with the detail of an existing entry.
 
     Try
-      ArgumentNullException.ThrowIfNull(inputLocation, "inputLocation")
+      If inputLocation Is Nothing Then Throw New ArgumentNullException("inputLocation")
       Dim ss As evtera.[lib].Configuration.station_settings = evtera.[lib].Configuration.station_settings.Fetch
       ' A name already present is not added a second time; the existing entry is passed to Merge
       ' instead.
@@ -185,7 +185,7 @@ Public Class PrepareLocation
 
         Else
           ' True maps to Portable and False to Static; IIf returns Object, hence the CType.
-          SetHostPortability(My.Computer.Name, CType(IIf(b, evtera.[lib].Misc.PortabilityModes.Portable, evtera.[lib].Misc.PortabilityModes.Static), evtera.[lib].Misc.PortabilityModes))
+          SetHostPortability(My.Computer.Name, CType(IIf(b, evtera.[lib].Misc.PortabilityModes.Movable, evtera.[lib].Misc.PortabilityModes.Fixed), evtera.[lib].Misc.PortabilityModes))
 
         End If
 

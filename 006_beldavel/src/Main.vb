@@ -20,7 +20,7 @@ Module Main
     ''' PhysicalAddress.None until registration supplies the station ID, and again after end.
     ''' </summary>
     Private _stationId As PhysicalAddress = PhysicalAddress.None
-    Private _myMode As New ModeController(Misc.Classifications.FR) With {.TestModeDuration = TimeSpan.FromMinutes(1)}
+    Private _myMode As New ModeController(evtera.lib.Misc.Classifications.ForReal) With {.TestModeDuration = TimeSpan.FromMinutes(1)}
     Private ReadOnly _emergencies As New EmergencyList
     ''' <summary>
     ''' Keyed by emergency ID. It holds escalators only for emergencies raised from this console,
@@ -86,7 +86,8 @@ Module Main
             ' Pads to a whole number of buffer widths so the background colour fills every row the
             ' text touches. With BufferWidth 80, a 100-character line pads to 160. An exact 80
             ' also pads to 160, which adds one blank coloured row.
-            ShowLine(s.PadRight(Console.BufferWidth * ((s.Length \ Console.BufferWidth) + 1)))
+            ' Output redirected to a file or pipe has no buffer width (0): the line is left as it is.
+            ShowLine(If(Console.BufferWidth = 0, s, s.PadRight(Console.BufferWidth * ((s.Length \ Console.BufferWidth) + 1))))
         Finally
             ' Colours are restored even when the write throws, so later output is not left in
             ' alert colours.
@@ -156,7 +157,7 @@ Module Main
         End With
     End Sub
 
-    Private Sub ShowAttendee(e As Emergency, helpersPlatform As Misc.Platforms, helpersLocationName As String, helpersName As String)
+    Private Sub ShowAttendee(e As Emergency, helpersPlatform As evtera.lib.Misc.Platforms, helpersLocationName As String, helpersName As String)
         With e
             Dim en = New PersonAndPlace(e.Platform, e.AtLocationName, e.Username, AtSymbol).Description()
             Dim hn = New PersonAndPlace(helpersPlatform, helpersLocationName, helpersName, AtSymbol).Description()
@@ -383,7 +384,7 @@ Module Main
     ''' <summary>
     ''' Records an attendee against matching emergencies and always acknowledges success.
     ''' </summary>
-    Private Function HandleIPMAttendingEmergency(msgIn As Message.AttendingEmergency) As Message.IInterProcessMessage
+    Private Function HandleIPMAttendingEmergency(msgIn As Message.AttendingEmergency) As IInterProcessMessage
         ' The escalator is told before the list is examined, whether or not the emergency is known
         ' here.
         If _escalators.ContainsKey(msgIn.ID) Then
@@ -425,7 +426,7 @@ Module Main
         Return Message.Ack.PrepareSuccess
     End Function
 
-    Private Function HandleIPMRaiseEmergency(msgIn As Message.RaiseEmergency) As Message.IInterProcessMessage
+    Private Function HandleIPMRaiseEmergency(msgIn As Message.RaiseEmergency) As IInterProcessMessage
         Dim e As Emergency
 
         ' A raise for an ID already listed reuses that entry, so resends do not add duplicate
@@ -451,7 +452,7 @@ Module Main
         Return Message.Ack.PrepareSuccess
     End Function
 
-    Private Function HandleIPMEmergencyOver(msgIn As Message.EmergencyOver) As Message.IInterProcessMessage
+    Private Function HandleIPMEmergencyOver(msgIn As Message.EmergencyOver) As IInterProcessMessage
 
         ' The escalator is told even when this console has no entry for the ID.
         If _escalators.ContainsKey(msgIn.ID) Then
@@ -551,7 +552,7 @@ Module Main
                                                                                    _locationController.SRID,
                                                                                    _locationController.Position,
                                                                                    e.Platform,
-                                                                                   Misc.Platforms.ConsoleCLI,
+                                                                                   evtera.lib.Misc.Platforms.Windows,
                                                                                    False)
 
         Dim response = _IPMClient.Send(msg)
@@ -698,7 +699,7 @@ Module Main
             Return
         End If
 
-        Dim response As Message.IInterProcessMessage = _IPMClient.Send(Message.InstanceEnd.Prepare)
+        Dim response As IInterProcessMessage = _IPMClient.Send(Message.InstanceEnd.Prepare)
 
         If response Is Nothing Then
             ShowLine("Failed to contact service")
@@ -729,14 +730,14 @@ Module Main
 
         ' The connect timeout comes from site settings, in milliseconds.
         Dim ipmc As New IPM.IPMClient("Obrenix.EVTERA.IPM.0") With {.ConnectTimeout = Configuration.site_settings.Fetch.IPMConnectionTimeoutMSecs}
-        Dim response = ipmc.Send(Message.InstanceStart.Prepare(True, _myUserName, Misc.PresentationTypes.CLI))
+        Dim response = ipmc.Send(Message.InstanceStart.Prepare(True, _myUserName, evtera.lib.Misc.PresentationTypes.DevTool))
 
         If response Is Nothing Then
             ShowLine("Failed to contact service")
         Else
             ShowLine(response.ToString)
 
-            Dim msga = CType(response, Message.AckInstanceStart)
+            Dim msga = TryCast(response, Message.AckInstanceStart)
             If msga IsNot Nothing Then
                 _stationId = msga.StationId
                 If Not String.IsNullOrEmpty(msga.LocationName) Then
@@ -869,16 +870,16 @@ Module Main
         End If
 
         ' Starts with no flags. "*" ORs in both.
-        Dim opts As Misc.RefreshOptions
+        Dim opts As evtera.lib.Misc.RefreshOptions
 
         If refreshCommand = "site" OrElse refreshCommand = "*" Then
             validSyntax = True
-            opts = opts Or Misc.RefreshOptions.SiteSetCache
+            opts = opts Or evtera.lib.Misc.RefreshOptions.SiteSettings
         End If
 
         If refreshCommand = "licence" OrElse refreshCommand = "*" Then
             validSyntax = True
-            opts = opts Or Misc.RefreshOptions.Licence
+            opts = opts Or evtera.lib.Misc.RefreshOptions.Licence
         End If
 
         If Not validSyntax Then
@@ -916,8 +917,8 @@ Module Main
         Else
             ShowLine(response.ToString)
 
-            With CType(response, Message.AckSetLocationName)
-                If .Success Then
+            With TryCast(response, Message.AckSetLocationName)
+                If TypeOf response Is Message.AckSetLocationName AndAlso .Success Then
                     ' The controller takes the name and group the service returned, not the
                     ' requested text.
                     LocationChanged(.LocationName, .GroupId)
@@ -939,22 +940,22 @@ Module Main
         End If
 
         ' Upper-cased before parsing. NotSet marks an unrecognised mode.
-        Dim newMode As Misc.Classifications = Classification.StringToEnum(arguments(1).ToUpper)
+        Dim newMode As evtera.lib.Misc.Classifications = Classification.StringToEnum(arguments(1).ToUpper)
 
-        If newMode = Misc.Classifications.NotSet Then
+        If newMode = evtera.lib.Misc.Classifications.Unknown Then
             ShowLine("Syntax error.  Use mode FR|JT")
             Return
         End If
 
-        Dim response As Message.IInterProcessMessage = _IPMClient.Send(Message.SetMode.Prepare(newMode))
+        Dim response As IInterProcessMessage = _IPMClient.Send(Message.SetMode.Prepare(newMode))
 
         If response Is Nothing Then
             ShowLine("Failed to contact service")
         Else
             ShowLine(response.ToString)
 
-            With CType(response, Message.AckSetMode)
-                If .Success Then
+            With TryCast(response, Message.AckSetMode)
+                If TypeOf response Is Message.AckSetMode AndAlso .Success Then
                     ' The local mode changes only on success, using the service's classification
                     ' and expiry.
                     ChangeMode(New ModeController(.Classification, .LastsUntil))
@@ -1048,7 +1049,9 @@ Module Main
 
             Show("beldavel> ")
 
-            Dim S As String = Console.ReadLine.Trim
+            ' The end of input (commands piped in) ends the program like QUIT.
+            Dim S As String = Console.ReadLine()?.Trim
+            If S Is Nothing Then Exit Sub
             If String.IsNullOrEmpty(S) Then
                 Continue While
             End If
@@ -1064,6 +1067,13 @@ Module Main
 
             HandleCommand(ss)
         End While
+    End Sub
+
+    ''' <summary>
+    ''' The command line, without the program, is one command; none runs the interactive prompt.
+    ''' </summary>
+    Public Sub Main(arguments() As String)
+        Run(arguments)
     End Sub
 
     <STAThread()> _

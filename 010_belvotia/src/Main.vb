@@ -234,16 +234,15 @@ Public Class Main
   Protected Overrides Sub OnStart(ByVal args() As String)
     AutoLog = False
     Try
-      ' Registering before the TraceSource is created lets listeners from the config file apply to
-      ' it.
-      Diagnostics.TraceConfiguration.Register()
+      ' The listeners of the config file apply to the TraceSource as it is created.
       _myTraceSource = New Diagnostics.TraceSource(Me.GetType().Namespace)
       Traces.finishSetupOfSharedListeners(_myTraceSource.Listeners)
 
       Dim deltaTime = Configuration.SettingsSection.Fetch.AdditionalTimeWhenStarting
       If deltaTime.TotalMilliseconds > 0 Then
         ' For example, 00:01:30 requests 90000 ms.
-        RequestAdditionalTime(CInt(deltaTime.TotalMilliseconds))
+        ' Under Mono (mono-service) there is no SCM to ask and RequestAdditionalTime throws NotImplementedException.
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then RequestAdditionalTime(CInt(deltaTime.TotalMilliseconds))
         _myTraceSource.TraceEvent(Diagnostics.TraceEventType.Verbose, 0, "Extra time ({0}ms) requested from SCM", deltaTime.TotalMilliseconds)
       End If
 

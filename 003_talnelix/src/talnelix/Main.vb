@@ -183,7 +183,7 @@ Namespace talnelix
             Dim refresh As RefreshOptions
             ' Any option other than SITE, LICENCE or * sets no flag, and Refresh is still called
             ' with none.
-            If s = "site" OrElse s = "*" Then refresh = refresh Or RefreshOptions.Site
+            If s = "site" OrElse s = "*" Then refresh = refresh Or RefreshOptions.SiteSettings
             If s = "licence" OrElse s = "*" Then refresh = refresh Or RefreshOptions.Licence
             _hub.Refresh(refresh)
 
@@ -327,14 +327,20 @@ Namespace talnelix
         ''' </summary>
         Private CommandLineSepChars() As Char = {" "c}
 
+        ''' <summary>
+        ''' The first item of the command line is the program, so words after it are one command.
+        ''' </summary>
+        Public Sub Main()
+            Run(Environment.GetCommandLineArgs())
+        End Sub
+
         <MTAThread>
         Public Sub Run(ByVal arguments() As String)
             Try
-                TraceConfiguration.Register()
                 Traces.finishSetupOfSharedListeners(New Diagnostics.TraceSource("belvotia.lib").Listeners)
                 ShowLine(AboutMsg)
                 If arguments.Length > 1 Then
-                    arguments.CopyTo(arguments, 1)
+                    arguments = arguments.Skip(1).ToArray()
                     HandleCommand(arguments)
                 Else
                     Interactive()

@@ -21,7 +21,7 @@ Friend Module Program
         rootCommand.AddOption(minimisedOption)
         ' Required, so when invoked through the parser msiFile is never Nothing; its DirectoryName
         ' feeds the licence and media steps.
-        Dim msiFileNameOption = New [Option](Of IO.FileInfo)("--msifile", "Full path & name of the installation file (the .msi file)") With {.ArgumentHelpName = "filename", .IsRequired = True}
+        Dim msiFileNameOption = New [Option](Of FileInfo)("--msifile", "Full path & name of the installation file (the .msi file)") With {.ArgumentHelpName = "filename", .IsRequired = True}
         rootCommand.AddOption(msiFileNameOption)
         Dim activationCodeOption = New [Option](Of String)("--activationCode", "Switch device to this licence") With {.ArgumentHelpName = "code"}
         rootCommand.AddOption(activationCodeOption)
@@ -42,7 +42,7 @@ Friend Module Program
     End Function
 
     Public Function RunActions(
-                                msiFile As IO.FileInfo,
+                                msiFile As FileInfo,
                                 Optional runMinimised As Boolean = False,
                                 Optional activationCode As String = Nothing,
                                 Optional locationName As String = Nothing,

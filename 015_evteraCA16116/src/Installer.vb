@@ -207,9 +207,9 @@ Imports System.ComponentModel
                 If Not Boolean.TryParse(lp, DoPromptVal) Then
                     _log.WriteLine(String.Format("{0}.Install: Unable to parse {1} property.  Must be either {2} or {3}", Me.GetType().FullName, DoPromptPropertyName, Boolean.TrueString, Boolean.FalseString))
                 Else
-                    ' True gives DatabaseLocationLocked and False gives FullyPortable.
+                    ' True gives Fixed (DatabaseLocationLocked) and False gives Movable (FullyPortable).
                     SetHostPortability(hostName:=My.Computer.Name,
-                                       portability:=IIf(DoPromptVal, [lib].Misc.PortabilityModes.DatabaseLocationLocked, [lib].Misc.PortabilityModes.FullyPortable))
+                                       portability:=IIf(DoPromptVal, [lib].Misc.PortabilityModes.Fixed, [lib].Misc.PortabilityModes.Movable))
                 End If
             End If
 

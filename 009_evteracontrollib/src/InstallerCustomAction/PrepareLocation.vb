@@ -30,10 +30,10 @@ Public Class PrepareLocation
     Try
       If inputLocation Is Nothing Then Throw New ArgumentNullException("inputLocation")
       Dim ss As evtera.[lib].Configuration.station_settings = evtera.[lib].Configuration.station_settings.Fetch
-      ' A name already present is not added a second time; the existing entry is passed to Merge
-      ' instead.
+      ' A name already present is not added a second time; the installer's details are merged
+      ' into the existing entry instead.
       If ss.Locations.ContainsKey(inputLocation.Name) Then
-        inputLocation.Merge(ss.Locations(inputLocation.Name))
+        ss.Locations(inputLocation.Name).Merge(inputLocation)
         myTrace.TraceInformation("Merged {0} with existing location of same name", inputLocation.Name)
       Else
         ss.Locations.Add(inputLocation.Name, inputLocation)

@@ -279,6 +279,7 @@ Public Class ReportEmergencyV2Form
         ColleagueCountField.Visible = False
 
         Me.AppendToTimeline(DateTime.Now, My.Resources.localisable.ReportEmergencyForm_Timeline_Cancelled, True)
+        MapForm.FindByEmergencyId(_emergency.ID)?.Cancelled(_emergency.Scene, _emergency.Position)
 
         Me.BringToForegound()
     End Sub
@@ -367,6 +368,13 @@ Public Class ReportEmergencyV2Form
         End If
 
         Me.AppendToTimeline(DateTime.Now, String.Format(My.Resources.localisable.ReportEmergencyForm_Timeline_Responded, whatHappened), True)
+
+        Dim map = MapForm.FindByEmergencyId(_emergency.ID)
+        If map IsNot Nothing AndAlso isResponseFromSelf Then
+            map.IWillAttend(respondersPosition, StationId, SID, i + 1)
+        ElseIf map IsNot Nothing Then
+            map.AttendedBy(whatHappened, respondersPosition, StationId, SID, i + If(_iAmAResponder, 1, 0))
+        End If
     End Sub
 
     Private Sub AvoidObscuring()
@@ -545,6 +553,14 @@ Public Class ReportEmergencyV2Form
         End If
 
         MapButton.Enabled = Not _emergency.Position.IsNull
+
+        ' The map that the Map button shows: the emergency and this user's location.
+        If MapButton.Enabled AndAlso MapForm.FindByEmergencyId(_emergency.ID) Is Nothing Then
+            With New MapForm
+                .RaisedBy(_emergency.ID, _emergency.Scene, _emergency.Position, _emergency.RaisedAtStationId, _emergency.RaisedBySessionId)
+                .MyLocation(_location.LocationName, _location.Position, _stationId, MySession.SID)
+            End With
+        End If
 
         ' This runs after IWillAttendButton is enabled, so a custom alert's CanRespondTo setting
         ' overrides that enable.

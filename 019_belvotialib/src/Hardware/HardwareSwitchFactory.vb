@@ -8,7 +8,7 @@ Namespace Hardware
         ''' </summary>
         Public Shared Function From(ByVal switchType As evtera.lib.Misc.HardwareSwitchTypes, ByVal connectionParams As Specialized.StringDictionary) As IHardwareSwitch
             Select Case switchType
-                Case evtera.lib.Misc.HardwareSwitchTypes.Serial
+                Case evtera.lib.Misc.HardwareSwitchTypes.RS232
                     Return RS232HardwareSwitch.From(connectionParams)
                 Case evtera.lib.Misc.HardwareSwitchTypes.BigGreenButton
                     Return BigGreenButtonHardwareSwitch.From(connectionParams)

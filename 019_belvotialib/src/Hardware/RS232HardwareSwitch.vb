@@ -20,6 +20,8 @@ Namespace Hardware
         Private _disabledPeriodBetweenPresses As TimeSpan
         Private _customAlertKey As String
         Private disposedValue As Boolean = False
+        ''' <summary>Mono never raises SerialPort.PinChanged: there CTS is polled instead.</summary>
+        Private _ctsPoll As Threading.Timer
 
         Public Event SwitchPositionChanged(ByVal sender As Object, ByVal e As EventArgs) Implements IHardwareSwitch.SwitchPositionChanged
         Public Event SwitchPressed(ByVal sender As Object, ByVal e As EventArgs) Implements IHardwareSwitch.SwitchPressed
@@ -157,12 +159,26 @@ Namespace Hardware
                 Close()
                 Throw
             End Try
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then _ctsPoll = New Threading.Timer(AddressOf PollCts, Nothing, 50, 50)
+        End Sub
+
+        Private Sub PollCts(ByVal state As Object)
+            SyncLock _ctsPoll
+                Dim port As ExtSerialPort = _port
+                If port Is Nothing Then Return
+                Try
+                    If port.CtsHolding Then SwitchDown() Else SwitchUp()
+                Catch exIO As IO.IOException
+                    NonOp(exIO)
+                End Try
+            End SyncLock
         End Sub
 
         ''' <summary>
         ''' Repeat calls return at once because _port is cleared.
         ''' </summary>
         Private Sub Close()
+            If _ctsPoll IsNot Nothing Then _ctsPoll.Dispose()
             If _port Is Nothing Then Return
             RemoveHandler _port.PinChanged, AddressOf PinChanged
             _port.Dispose()

@@ -50,9 +50,9 @@ Namespace ISM.Message
 
         Public Property RespondersPosition As SqlGeography
 
-        Public Property RaisedOnPlatform As Misc.Platforms
+        Public Property RaisedOnPlatform As evtera.lib.Misc.Platforms
 
-        Public Property ResponseFromPlatform As Misc.Platforms
+        Public Property ResponseFromPlatform As evtera.lib.Misc.Platforms
 
         ''' <summary>
         ''' This is set only through its backing field, in Create, Prepare and Shrink. It is written
@@ -172,14 +172,14 @@ Namespace ISM.Message
                 If reader.BaseStream.Position < reader.BaseStream.Length Then
                     _RaisedOnPlatform = Platform.CharToEnum(reader.ReadChar)
                 Else
-                    _RaisedOnPlatform = Platforms.UnSet
+                    _RaisedOnPlatform = Platforms.Unknown
                 End If
 
 
                 If reader.BaseStream.Position < reader.BaseStream.Length Then
                     _ResponseFromPlatform = Platform.CharToEnum(reader.ReadChar)
                 Else
-                    _ResponseFromPlatform = Platforms.UnSet
+                    _ResponseFromPlatform = Platforms.Unknown
                 End If
 
                 If reader.BaseStream.Position < reader.BaseStream.Length Then
@@ -354,14 +354,14 @@ Namespace ISM.Message
 
                 _RaisedOnPlatform = Platform.CharToEnum(CType(fromParts(17), Char))
             Else
-                _RaisedOnPlatform = Platforms.UnSet
+                _RaisedOnPlatform = Platforms.Unknown
             End If
 
             If fromParts.Length > 18 Then
                 _ResponseFromPlatform = Platform.CharToEnum(CType(fromParts(18), Char))
             Else
 
-                _ResponseFromPlatform = Platforms.UnSet
+                _ResponseFromPlatform = Platforms.Unknown
             End If
 
             If fromParts.Length > 19 Then
@@ -447,8 +447,8 @@ Namespace ISM.Message
             respondersPosition As SqlGeography,
             raisedByPhoneNumber As String,
             respondersPhoneNumber As String,
-            raisedOnPlatform As Misc.Platforms,
-            responseFromPlatform As Misc.Platforms
+            raisedOnPlatform As evtera.lib.Misc.Platforms,
+            responseFromPlatform As evtera.lib.Misc.Platforms
         ) As AttendingEmergency
             ' This stamps the sending station's IP and device id from local settings. Every other
             ' argument is stored as given without validation, so the preconditions of GetPayload
@@ -515,7 +515,14 @@ Namespace ISM.Message
         ''' <summary>
         '''     Gets or sets the Header Options flags
         ''' </summary>
-        Public Property HeaderFlags As Options
+        Public Shadows Property HeaderFlags As Options
+            Get
+                Return MyBase.HeaderFlags
+            End Get
+            Set(value As Options)
+                MyBase.HeaderFlags = value
+            End Set
+        End Property
 
 
 #Region "Shrinkable"

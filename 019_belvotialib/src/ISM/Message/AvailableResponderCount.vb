@@ -105,7 +105,14 @@ Namespace ISM.Message
         ''' <summary>
         '''     Gets or sets the Header Options flags
         ''' </summary>
-        Public Property HeaderFlags As Options
+        Public Shadows Property HeaderFlags As Options
+            Get
+                Return MyBase.HeaderFlags
+            End Get
+            Set(value As Options)
+                MyBase.HeaderFlags = value
+            End Set
+        End Property
 
     End Class
 End Namespace

@@ -104,7 +104,7 @@ Public Class Emergency
     ''' <summary>
     ''' Indicates the user's platform
     ''' </summary>
-    Public Property Platform As Misc.Platforms
+    Public Property Platform As evtera.lib.Misc.Platforms
 
     ''' <summary>
     ''' Has this Emergency been shrunken?
@@ -277,7 +277,7 @@ Public Class Emergency
                                    SRID As SpatialReferenceId,
                                    position As SqlGeography,
                                    contactTelephoneNumber As String,
-                                   platform As Misc.Platforms) As Emergency
+                                   platform As evtera.lib.Misc.Platforms) As Emergency
 
         Dim Cfg As MyNetwork = MyNetwork.GetInstance()
         ' The header station fields and the RaisedAt fields come from the same network instance
@@ -339,7 +339,14 @@ Public Class Emergency
 
     Public Property StationId As PhysicalAddress Implements IInterStationMessage.StationId
     Public Property StationIP As IPAddress Implements IInterStationMessage.StationIP
-    Public Property HeaderFlags As Options
+    Public Shadows Property HeaderFlags As Options
+        Get
+            Return MyBase.HeaderFlags
+        End Get
+        Set(value As Options)
+            MyBase.HeaderFlags = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' Returns a trimmed copy and leaves this instance's string properties untouched. Fields are
@@ -499,7 +506,14 @@ Public Class EmergencyOver
 
     Public Property StationId As PhysicalAddress Implements IInterStationMessage.StationId
     Public Property StationIP As IPAddress Implements IInterStationMessage.StationIP
-    Public Property HeaderFlags As Options
+    Public Shadows Property HeaderFlags As Options
+        Get
+            Return MyBase.HeaderFlags
+        End Get
+        Set(value As Options)
+            MyBase.HeaderFlags = value
+        End Set
+    End Property
 End Class
 
 
@@ -586,7 +600,14 @@ Public Class Goodbye
     ''' </summary>
     Public Sub Create(fromParts() As String) Implements IInterStationMessage.Create
     End Sub
-    Public Property HeaderFlags As Options
+    Public Shadows Property HeaderFlags As Options
+        Get
+            Return MyBase.HeaderFlags
+        End Get
+        Set(value As Options)
+            MyBase.HeaderFlags = value
+        End Set
+    End Property
 End Class
 
 

@@ -1,0 +1,10 @@
+''' <summary>The Hub's periodic health signal: Healthy while the network is up.</summary>
+Public Class PulseEventArgs
+    Inherits EventArgs
+
+    Public ReadOnly Property Healthy As Boolean
+
+    Public Sub New(healthy As Boolean)
+        Me.Healthy = healthy
+    End Sub
+End Class

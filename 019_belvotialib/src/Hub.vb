@@ -15,7 +15,7 @@ Imports IPMMessage = evtera.lib.IPM.Message
 ''' to every registered instance, the sender's included. The Physical layer holds the sockets that
 ''' reach the other stations (ISM). Nothing starts before Start, so listeners can be attached first.
 ''' </summary>
-Public Class Hub
+Partial Public Class Hub
     Implements IDisposable
 
     ''' <summary>What Start and Stop act on.</summary>
@@ -40,15 +40,7 @@ Public Class Hub
     Private ReadOnly _sessions As New LogonSessionList
     Private ReadOnly _mode As New ModeController
     Private _ipmServer As IPMServer
-    Private _tcpIn As TCPIn
-    Private _udpOut As UDPOut
     Private _pulseTimer As Threading.Timer
-
-    Public ReadOnly Property Master As New MasterStation
-    ''' <summary>The other stations, as their heartbeats tell.</summary>
-    Public ReadOnly Property Stations As New StationList
-    ''' <summary>The site's other subnets; known only at the master.</summary>
-    Public ReadOnly Property Subnets As New Dictionary(Of IPNetwork, SubnetStatus)
 
     Public Function BridgeStatus() As String
         Return If(site_settings.Fetch.SuppressConnectionToBridge, "Suppressed", "Not connected")
@@ -78,16 +70,7 @@ Public Class Hub
                 AddHandler _ipmServer.OnMessageReceivedEvent, AddressOf OnInterProcessMessage
                 AddHandler _ipmServer.OnErrorEvent, AddressOf OnInterProcessError
             Case Layers.Physical
-                If _tcpIn IsNot Nothing Then Return
-                Try
-                    _udpOut = New UDPOut(IPAddress.Any, 0)
-                    _tcpIn = New TCPIn(IPAddress.Any, site_settings.Fetch.TCPPort, Licence.Fetch.SiteId)
-                    AddHandler _tcpIn.OnMessageReceivedEvent, AddressOf OnInterStationMessage
-                    AddHandler _tcpIn.OnErrorEvent, AddressOf OnInterStationError
-                Catch ex As Exception
-                    traceSource.TraceEvent(TraceEventType.Warning, 0, "Hub: network components not started: {0}", ex.Message)
-                    [Stop](Layers.Physical)
-                End Try
+                StartNetwork()
         End Select
     End Sub
 
@@ -99,17 +82,22 @@ Public Class Hub
                 _ipmServer.Dispose()
                 _ipmServer = Nothing
             Case Layers.Physical
-                If _tcpIn IsNot Nothing Then _tcpIn.Close()
-                If _udpOut IsNot Nothing Then _udpOut.Close()
-                _tcpIn = Nothing
-                _udpOut = Nothing
+                StopNetwork()
         End Select
+    End Sub
+
+    ''' <summary>Opens the network components (Hub.Network.vb); a port that cannot be opened is
+    ''' traced and leaves the station's own clients served all the same.</summary>
+    Partial Private Sub StartNetwork()
+    End Sub
+
+    Partial Private Sub StopNetwork()
     End Sub
 
     Private Sub OnPulseTimer(state As Object)
         Dim healthy As Boolean
         Try
-            healthy = _tcpIn IsNot Nothing AndAlso MyNetwork.GetInstance.IsAvailable
+            healthy = MyNetwork.GetInstance.IsAvailable
         Catch ex As Exception
             healthy = False
         End Try
@@ -144,7 +132,14 @@ Public Class Hub
                 traceSource.TraceEvent(TraceEventType.Error, 0, "Hub.Refresh: licence: {0}", ex.Message)
             End Try
         End If
-        If changed Then RaiseEvent SettingsChanged(Me, EventArgs.Empty)
+        If changed Then
+            SpreadRefresh(options)
+            RaiseEvent SettingsChanged(Me, EventArgs.Empty)
+        End If
+    End Sub
+
+    ''' <summary>Passes what Refresh, SetLicence or SetSiteConfiguration kept on to the other stations.</summary>
+    Partial Private Sub SpreadRefresh(options As evtera.lib.Misc.RefreshOptions)
     End Sub
 
     ''' <summary>Writes site.xml unless the one there is as new; True when written.</summary>
@@ -171,13 +166,13 @@ Public Class Hub
     End Function
 
     Private Function Registered(pid As Integer) As Boolean
-        SyncLock _instances
+        SyncLock _sessions
             Return _instances.Values.Any(Function(i) i.ProcessId = pid)
         End SyncLock
     End Function
 
     Private Function Registered(sid As SecurityIdentifier, pid As Integer) As Boolean
-        SyncLock _instances
+        SyncLock _sessions
             Return _instances.ContainsKey(Key(sid, pid))
         End SyncLock
     End Function
@@ -231,7 +226,7 @@ Public Class Hub
             Case TypeOf msg Is IPMMessage.InstanceEnd
                 InstanceEnd(sid, pid)
             Case TypeOf msg Is IPMMessage.LastUserActivity
-                SyncLock _instances
+                SyncLock _sessions
                     Dim ls As LogonSession = Nothing
                     If _sessions.TryGetValue(sid, ls) Then ls.LastActivity = Date.Now.AddSeconds(-CType(msg, IPMMessage.LastUserActivity).SecsSinceLastActivity)
                 End SyncLock
@@ -247,10 +242,14 @@ Public Class Hub
                 Refresh(CType(msg, IPMMessage.Refresh).Options)
             Case TypeOf msg Is IPMMessage.SetLicence
                 CType(msg, IPMMessage.SetLicence).Licence.Persist()
+                SpreadRefresh(evtera.lib.Misc.RefreshOptions.Licence)
                 RaiseEvent SettingsChanged(Me, EventArgs.Empty)
             Case TypeOf msg Is IPMMessage.SetSiteConfiguration
                 With CType(msg, IPMMessage.SetSiteConfiguration)
-                    If WriteSiteConfiguration(.SettingsData, .LastModified.ToUniversalTime) Then RaiseEvent SettingsChanged(Me, EventArgs.Empty)
+                    If WriteSiteConfiguration(.SettingsData, .LastModified.ToUniversalTime) Then
+                        SpreadRefresh(evtera.lib.Misc.RefreshOptions.SiteSettings)
+                        RaiseEvent SettingsChanged(Me, EventArgs.Empty)
+                    End If
                 End With
             Case TypeOf msg Is IPMMessage.SettingsChanged
                 Select Case CType(msg, IPMMessage.SettingsChanged).File
@@ -265,7 +264,8 @@ Public Class Hub
                 Return IPMMessage.AckSetMode.Prepare(_mode)
             Case TypeOf msg Is IPMMessage.RaiseEmergency, TypeOf msg Is IPMMessage.AttendingEmergency, TypeOf msg Is IPMMessage.EmergencyOver
                 If Not NetworkAvailable() Then Return IPMMessage.Ack.PrepareNetworkUnavailable
-                ToEveryInstance(msg)
+                SendToInstances(msg)
+                SendToStations(msg)
             Case Else
                 Return IPMMessage.Ack.Prepare(String.Format("{0} is not served", msg.GetType.Name))
         End Select
@@ -274,7 +274,7 @@ Public Class Hub
 
     Private Function InstanceStart(msg As IPMMessage.InstanceStart) As IInterProcessMessage
         Dim locationName As String = LocationOf(msg.HostName)
-        SyncLock _instances
+        SyncLock _sessions
             Dim isNew As Boolean = Not _instances.ContainsKey(Key(msg.SessionSID, msg.ProcessId))
             _instances(Key(msg.SessionSID, msg.ProcessId)) = msg
             If msg.HumanPresent Then
@@ -296,7 +296,7 @@ Public Class Hub
     End Function
 
     Private Sub InstanceEnd(sid As SecurityIdentifier, pid As Integer)
-        SyncLock _instances
+        SyncLock _sessions
             If Not _instances.Remove(Key(sid, pid)) Then Return
             Dim ls As LogonSession = Nothing
             If _sessions.TryGetValue(sid, ls) Then
@@ -310,7 +310,7 @@ Public Class Hub
     ''' <summary>Every logon session of this station and of the stations heard from.</summary>
     Private Function Colleagues() As ColleagueList
         Dim result As New ColleagueList
-        SyncLock _instances
+        SyncLock _sessions
             For Each ls In _sessions.Values
                 result.Add(New ColleagueListEntry(station_settings.Fetch.DeviceId, ls))
             Next
@@ -327,7 +327,7 @@ Public Class Hub
         If Not evtera.lib.LocationName.Valid(locationName) Then Return IPMMessage.AckSetLocationName.Prepare(String.Format("'{0}' is not a valid location name", locationName))
         Dim groupId As Integer = GroupOf(locationName)
         Dim session As LogonSession = Nothing
-        SyncLock _instances
+        SyncLock _sessions
             Dim hostName As String = _instances(Key(sid, pid)).HostName
             Dim station = station_settings.Fetch
             If Not station.Hosts.ContainsKey(hostName) Then station.HostUpdated(New host With {.Name = hostName})
@@ -351,10 +351,17 @@ Public Class Hub
         End Try
     End Function
 
+    ''' <summary>This station's logon sessions; SyncLock on it while using it.</summary>
+    Friend ReadOnly Property LogonSessions As LogonSessionList
+        Get
+            Return _sessions
+        End Get
+    End Property
+
     ''' <summary>Sends msg to the pipe of every registered instance, each on a thread of its own.</summary>
-    Private Sub ToEveryInstance(msg As IInterProcessMessage)
+    Friend Sub SendToInstances(msg As IInterProcessMessage)
         Dim pids As List(Of Integer)
-        SyncLock _instances
+        SyncLock _sessions
             pids = _instances.Values.Select(Function(i) i.ProcessId).Distinct.ToList
         End SyncLock
         For Each pid In pids
@@ -366,15 +373,9 @@ Public Class Hub
                 End Sub)
         Next
     End Sub
-#End Region
 
-#Region " ISM: the other stations "
-    Private Sub OnInterStationMessage(sender As Object, e As InterStationMessageReceivedEventArgs)
-        traceSource.TraceEvent(TraceEventType.Verbose, 0, "Hub ISM from {0}: {1}", e.FromIP, e.MsgIn)
-    End Sub
-
-    Private Sub OnInterStationError(sender As Object, e As InterStationMessageErrorEventArgs)
-        traceSource.TraceEvent(TraceEventType.Warning, 0, "Hub ISM from {0}: {1}", e.FromIP, e.Exception.Message)
+    ''' <summary>Sends a local client's alert, attend or all clear to the other stations (Hub.Network.vb).</summary>
+    Partial Private Sub SendToStations(msg As IInterProcessMessage)
     End Sub
 #End Region
 
@@ -395,48 +396,6 @@ Public Class Hub
         GC.SuppressFinalize(Me)
     End Sub
 #End Region
-End Class
-
-''' <summary>The master of this station's subnet, once known.</summary>
-Public Class MasterStation
-    Public Property Address As IPAddress
-    Public Property Joker As Joker
-
-    Public ReadOnly Property IsKnown As Boolean
-        Get
-            Return Address IsNot Nothing
-        End Get
-    End Property
-
-    Public ReadOnly Property IsMe As Boolean
-        Get
-            Try
-                Return IsKnown AndAlso Address.Equals(MyNetwork.GetInstance.IPAddress)
-            Catch ex As Exception
-                Return False
-            End Try
-        End Get
-    End Property
-End Class
-
-''' <summary>Another subnet of the site, as its master sees it.</summary>
-Public Class SubnetStatus
-    Public Enum States
-        Undiscovered
-        Discovering
-        Connected
-    End Enum
-
-    Public Property Address As IPNetwork
-    Public Property Master As IPAddress
-    Public Property Status As States
-    Public Property LastAttemptToContact As Date
-
-    Public ReadOnly Property PeriodSinceLastAttemptToContact As TimeSpan
-        Get
-            Return Date.Now - LastAttemptToContact
-        End Get
-    End Property
 End Class
 
 ''' <summary>A client of this station changed its location: Session holds the new name.</summary>

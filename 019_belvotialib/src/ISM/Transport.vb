@@ -13,8 +13,9 @@ Namespace ISM
 Public Class Wire
     Public Shared ReadOnly HeaderSize As Integer = Marshal.SizeOf(GetType(ISM.Header))
 
-    ''' <summary>The header and payload of msg, stamped with the site id.</summary>
-    Public Shared Function ToBytes(msg As IInterStationMessage, site As SiteId) As Byte()
+    ''' <summary>The header and payload of msg; the header holds this station's licence site when msg is
+    ''' SiteSpecific, else zeros.</summary>
+    Public Shared Function ToBytes(msg As IInterStationMessage) As Byte()
         Dim payload() As Byte = CType(msg.GetPayload, MemoryStream).ToArray
         If payload.Length > Int16.MaxValue Then Throw New ArgumentException("ISM payload too long", NameOf(msg))
         Dim h As New ISM.Header With {
@@ -22,7 +23,7 @@ Public Class Wire
             .IP = If(msg.StationIP Is Nothing, New Byte(3) {}, msg.StationIP.GetAddressBytes),
             .MAC = If(msg.StationId Is Nothing, New Byte(5) {}, msg.StationId.GetAddressBytes),
             .Flags = CObj(msg).HeaderFlags,
-            .SiteId = SiteToBytes(site),
+            .SiteId = SiteToBytes(If(msg.SiteSpecific, Licence.Fetch.SiteId, SiteId.Empty)),
             .PayloadLength = CShort(payload.Length)}
         Dim result(HeaderSize + payload.Length - 1) As Byte
         Dim p As IntPtr = Marshal.AllocHGlobal(HeaderSize)
@@ -38,8 +39,8 @@ Public Class Wire
 
     ''' <summary>
     ''' The message in data with StationId, StationIP and HeaderFlags from its header; Nothing for
-    ''' a type without a class, or a site-specific message of a site other than siteFilter (unless
-    ''' that is SiteId.AllSites).
+    ''' a type without a class, or for a site other than siteFilter (a header without a site, and
+    ''' SiteId.AllSites as filter, let every message through).
     ''' </summary>
     Public Shared Function FromBytes(data() As Byte, siteFilter As SiteId) As IInterStationMessage
         If data.Length < HeaderSize Then Throw New InvalidDataException("ISM shorter than its header")
@@ -55,8 +56,8 @@ Public Class Wire
         Dim t As Type = ISM.MessageTypeEnumToType(h.Type)
         If t Is Nothing Then Return Nothing
         Dim msg = CType(Activator.CreateInstance(t), IInterStationMessage)
-        If msg.SiteSpecific AndAlso Not SiteId.AllSites.Equals(siteFilter) AndAlso
-            Not SiteFromBytes(h.SiteId).Equals(If(siteFilter, SiteId.Empty)) Then Return Nothing
+        Dim site As SiteId = SiteFromBytes(h.SiteId)
+        If Not site.Equals(SiteId.Empty) AndAlso Not SiteId.AllSites.Equals(siteFilter) AndAlso Not site.Equals(siteFilter) Then Return Nothing
         msg.Create(New MemoryStream(data, HeaderSize, h.PayloadLength))
         msg.StationId = New PhysicalAddress(h.MAC)
         msg.StationIP = New IPAddress(h.IP)
@@ -154,7 +155,7 @@ Public Class TCPIn
                 Dim e As New InterStationMessageReceivedEventArgs(from, msg)
                 RaiseEvent OnMessageReceivedEvent(Me, e)
                 If e.MsgOut IsNot Nothing Then
-                    Dim reply() As Byte = Wire.ToBytes(e.MsgOut, Licence.Fetch.SiteId)
+                    Dim reply() As Byte = Wire.ToBytes(e.MsgOut)
                     stream.Write(reply, 0, reply.Length)
                 End If
             End Using
@@ -178,7 +179,7 @@ Public Class UDPOut
 
     ''' <summary>Sends once, then repeatCount more times repeatInterval apart.</summary>
     Public Sub Send(msg As IInterStationMessage, remote As IPEndPoint, repeatCount As UShort, repeatInterval As TimeSpan)
-        Dim data() As Byte = Wire.ToBytes(msg, Licence.Fetch.SiteId)
+        Dim data() As Byte = Wire.ToBytes(msg)
         For i As Integer = 0 To repeatCount
             If i > 0 Then Threading.Thread.Sleep(repeatInterval)
             _client.Send(data, data.Length, remote)

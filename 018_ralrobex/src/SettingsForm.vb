@@ -7,7 +7,7 @@ Public Class SettingsForm
     ''' Read once when the form is built. It gates every administrator-only control and every write
     ''' below.
     ''' </summary>
-    Private _mayAmendAnySetting As Boolean = Environment.IsPrivilegedProcess
+    Private _mayAmendAnySetting As Boolean = New Security.Principal.WindowsPrincipal(Security.Principal.WindowsIdentity.GetCurrent()).IsInRole(Security.Principal.WindowsBuiltInRole.Administrator)
     Private Const KEY_HARDWARE_SWITCH_IMAGE As String = "switch.png"
 
     ''' <summary>
@@ -178,15 +178,15 @@ Public Class SettingsForm
         ChooseLocationControl1.LocationName = _locationName
         ' The checkbox is ticked only for Portability None. PersistControls maps ticked back to
         ' None and unticked to Local, so any other mode is saved as Local.
-        ChooseLocationControl1.DontAskAgain = (_host.Portability = evtera.lib.Misc.PortabilityModes.None)
+        ChooseLocationControl1.DontAskAgain = (_host.Portability = evtera.lib.Misc.PortabilityModes.Fixed)
         If _mayAmendAnySetting Then
             ' Administrators always get Read and Write here, whatever the host grants users.
-            ChooseLocationControl1.Permissions = evtera.lib.Misc.LocationNamePermissions.Read + evtera.lib.Misc.LocationNamePermissions.Write
+            ChooseLocationControl1.Permissions = evtera.lib.Misc.LocationNamePermissions.SelectFromList + evtera.lib.Misc.LocationNamePermissions.ModifyList
             ClearLocationHistoryButton.Enabled = True
         Else
             ChooseLocationControl1.Permissions = _host.LocationNameUserPermissions
             ' Non-administrators may clear history only if the host grants the Write bit.
-            ClearLocationHistoryButton.Enabled = (_host.LocationNameUserPermissions And evtera.lib.Misc.LocationNamePermissions.Write) > 0
+            ClearLocationHistoryButton.Enabled = (_host.LocationNameUserPermissions And evtera.lib.Misc.LocationNamePermissions.ModifyList) > 0
         End If
 
         AllowCloseField.Enabled = _mayAmendAnySetting
@@ -205,9 +205,9 @@ Public Class SettingsForm
         Select Case True
             Case _host.LocationNameUserPermissions = evtera.lib.Misc.LocationNamePermissions.None
                 UserPermissionsField.SelectedIndex = 0
-            Case _host.LocationNameUserPermissions = evtera.lib.Misc.LocationNamePermissions.Read
+            Case _host.LocationNameUserPermissions = evtera.lib.Misc.LocationNamePermissions.SelectFromList
                 UserPermissionsField.SelectedIndex = 1
-            Case (_host.LocationNameUserPermissions And evtera.lib.Misc.LocationNamePermissions.Write) > 0
+            Case (_host.LocationNameUserPermissions And evtera.lib.Misc.LocationNamePermissions.ModifyList) > 0
                 UserPermissionsField.SelectedIndex = 2
         End Select
 
@@ -301,9 +301,9 @@ Public Class SettingsForm
         ' The trimmed name is what callers read through LocationName after OK.
         _locationName = ChooseLocationControl1.LocationName.Trim()
         If ChooseLocationControl1.DontAskAgain Then
-            _host.Portability = evtera.lib.Misc.PortabilityModes.None
+            _host.Portability = evtera.lib.Misc.PortabilityModes.Fixed
         Else
-            _host.Portability = evtera.lib.Misc.PortabilityModes.Local
+            _host.Portability = evtera.lib.Misc.PortabilityModes.Movable
         End If
         If _mayAmendAnySetting Then
             With Configuration.all_users_settings.Fetch
@@ -315,10 +315,10 @@ Public Class SettingsForm
                 Case 0
                     _host.LocationNameUserPermissions = evtera.lib.Misc.LocationNamePermissions.None
                 Case 1
-                    _host.LocationNameUserPermissions = evtera.lib.Misc.LocationNamePermissions.Read
+                    _host.LocationNameUserPermissions = evtera.lib.Misc.LocationNamePermissions.SelectFromList
                 Case 2
                     _host.LocationNameUserPermissions =
-                        evtera.lib.Misc.LocationNamePermissions.Read + evtera.lib.Misc.LocationNamePermissions.Write
+                        evtera.lib.Misc.LocationNamePermissions.SelectFromList + evtera.lib.Misc.LocationNamePermissions.ModifyList
             End Select
         End If
 
@@ -410,15 +410,15 @@ Public Class SettingsForm
         MainForm.TransparencyWhenOutOfFocus = TransparencyField.Value
     End Sub
 
-    Private Sub ChooseLocationControl1_Validated(sender As Object, e As EventArgs)
+    Private Sub ChooseLocationControl1_Validated(sender As Object, e As EventArgs) Handles ChooseLocationControl1.Validated
         ErrorProvider1.SetError(ChooseLocationControl1.NameField, String.Empty)
     End Sub
 
-    Private Sub ChooseLocationControl1_Validating(sender As Object, e As CancelEventArgs)
+    Private Sub ChooseLocationControl1_Validating(sender As Object, e As CancelEventArgs) Handles ChooseLocationControl1.Validating
         If Not ChooseLocationControl1.IsValid Then
             e.Cancel = True
             ChooseLocationControl1.NameField.SelectAll()
-            ErrorProvider1.SetError(ChooseLocationControl1.NameField, My.Resources.localisable.ChooseLocationForm_ShortDescriptionRequired)
+            ErrorProvider1.SetError(ChooseLocationControl1.NameField, String.Format(My.Resources.localisable.ChooseLocationForm_ShortDescriptionRequired, String.Join(" ", evtera.lib.Misc.ReservedChars())))
         End If
     End Sub
 
@@ -479,7 +479,7 @@ Public Class SettingsForm
         Dim Result As New List(Of String)
         For Each aHardwareSwitchItem As System.Windows.Forms.ListViewItem In HardwareSwitchesListView.Items
             Dim aHardwareSwitch = CType(aHardwareSwitchItem.Tag, evtera.lib.Configuration.hardware_switch)
-            If aHardwareSwitch.SwitchType = evtera.lib.Misc.HardwareSwitchTypes.serial Then
+            If aHardwareSwitch.SwitchType = evtera.lib.Misc.HardwareSwitchTypes.RS232 Then
                 ' When editing, this list includes the edited switch's own port.
                 Result.Add(aHardwareSwitch.ConnectionParameters("port"))
             End If
@@ -494,7 +494,7 @@ Public Class SettingsForm
         With aSwitch
             ' A new switch starts as serial and shadowing the console. It joins the list only on
             ' OK and is saved only when the settings are accepted.
-            .SwitchType = evtera.lib.Misc.HardwareSwitchTypes.serial
+            .SwitchType = evtera.lib.Misc.HardwareSwitchTypes.RS232
             .ShadowConsole()
         End With
         Using theSwitchSettingsForm As New HardwareSwitchSettingsForm
@@ -599,7 +599,7 @@ Public Class SettingsForm
     Private Sub SiteSettingsDownloadNowButton_Click(sender As Object, e As EventArgs) Handles SiteSettingsDownloadNowButton.Click
         Cursor.Current = Cursors.WaitCursor
         Try
-            MainForm.DoRefresh(evtera.lib.Misc.RefreshOptions.refreshExcludeGui)
+            MainForm.DoRefresh(evtera.lib.Misc.RefreshOptions.SiteSettings)
             PopulateSiteSettingsLastModifiedField()
         Finally : Cursor.Current = Cursors.Default
         End Try

@@ -1,8 +1,12 @@
 ''' <summary>
 ''' Stand-in for the PacDrive SDK, the USB LED controller board's managed wrapper. There is no board
-''' and no native DLL here: Initialize finds no device and every LED call fails.
+''' and no native DLL here: Initialize finds the boards in AttachedBoards (none, unless a test plugs
+''' some in); the LEDs light nothing.
 ''' </summary>
 Public Class PacDrive
+    ''' <summary>Boards plugged in: none here; only a test sets it.</summary>
+    Public Shared Property AttachedBoards As Integer = 0
+
     ''' <summary>Told when a board is plugged in or out (never, here).</summary>
     Public Delegate Sub DeviceChangedCallback(deviceId As Integer, attached As Boolean)
 
@@ -15,7 +19,7 @@ Public Class PacDrive
 
     ''' <summary>Looks for boards and returns how many there are.</summary>
     Public Function Initialize() As Integer
-        _deviceCount = 0
+        _deviceCount = AttachedBoards
         Return _deviceCount
     End Function
 

@@ -189,6 +189,7 @@ Namespace WindowsForms
                 _dragFrom = e.Location
             End If
             For Each m In AllMarkers
+                m.LocalPosition = FromLatLngToLocal(m.Position)
                 Dim over = m.IsVisible AndAlso m.Area.Contains(e.Location)
                 If over AndAlso Not m.IsMouseOver Then
                     m.IsMouseOver = True

@@ -178,6 +178,10 @@ Public Class HubTests
         Assert.True(Assert.IsType(Of Ack)(Service.Send(ending)).IsOk)
         Assert.Equal(Ack.INSTANCE_NOT_REGISTERED, Assert.IsType(Of Ack)(Service.Send(Over(raised.ID, PidA))).Message)
         Assert.Single(Assert.IsType(Of AckGetColleagueList)(Service.Send(getColleagues)).Colleagues)
+
+        ' a stopped Hub serves no more
+        Hub.Stop(Hub.Layers.Local)
+        Assert.Null(New IPMClient(IPMHelper.IPM_PIPENAME_INTO_SERVICE) With {.ConnectTimeout = 500}.Send(GetStatus.Prepare))
     End Sub
 
     ''' <summary>Without a licence the Hub runs (empty site id); a refresh asks the licence server,

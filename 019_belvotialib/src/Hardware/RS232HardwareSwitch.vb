@@ -20,8 +20,10 @@ Namespace Hardware
         Private _disabledPeriodBetweenPresses As TimeSpan
         Private _customAlertKey As String
         Private disposedValue As Boolean = False
-        ''' <summary>Mono never raises SerialPort.PinChanged: there CTS is polled instead.</summary>
+        ''' <summary>Mono never raises SerialPort.PinChanged: there CTS is polled instead, and a
+        ''' change acts as PinChanged would.</summary>
         Private _ctsPoll As Threading.Timer
+        Private _lastCts As Boolean?
 
         Public Event SwitchPositionChanged(ByVal sender As Object, ByVal e As EventArgs) Implements IHardwareSwitch.SwitchPositionChanged
         Public Event SwitchPressed(ByVal sender As Object, ByVal e As EventArgs) Implements IHardwareSwitch.SwitchPressed
@@ -167,7 +169,11 @@ Namespace Hardware
                 Dim port As ExtSerialPort = _port
                 If port Is Nothing Then Return
                 Try
-                    If port.CtsHolding Then SwitchDown() Else SwitchUp()
+                    Dim cts As Boolean = port.CtsHolding
+                    Dim changed As Boolean = _lastCts.HasValue AndAlso _lastCts.Value <> cts
+                    _lastCts = cts
+                    If Not changed Then Return
+                    If cts Then SwitchDown() Else SwitchUp()
                 Catch exIO As IO.IOException
                     NonOp(exIO)
                 End Try

@@ -12,6 +12,7 @@ Namespace Hardware
 
         Private _myTraceSource As New System.Diagnostics.TraceSource(Me.GetType.Namespace)
         Private _port As ExtSerialPort
+        Private _portName As String
         Private _disabledUntil As DateTime
         Private _locationName As String
         Private _shadowsConsole As Boolean
@@ -152,6 +153,7 @@ Namespace Hardware
                 Throw New ArgumentNullException("portName")
             End If
 
+            _portName = portName
             _port = New ExtSerialPort(portName)
             AddHandler _port.PinChanged, AddressOf PinChanged
             _port.RtsEnable = True
@@ -259,7 +261,7 @@ Namespace Hardware
         Public ReadOnly Property Id() As String Implements IHardwareSwitch.Id
             Get
                 ' Port "COM3" gives "RS232\COM3".
-                Return String.Format("RS232\{0}", _port.PortName)
+                Return String.Format("RS232\{0}", _portName)
             End Get
         End Property
 

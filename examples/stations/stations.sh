@@ -42,7 +42,7 @@ run)
     p=$(cat "$root/.prefix") name=$1
     shift
     exec ip netns exec "$p-$name" unshare -m sh -c '
-        mount --bind "$1/$2" "$1/station"
+        mount --bind "$1/$2" "$1/station" || exit 1
         export XDG_DATA_HOME="$1/station/share" XDG_CONFIG_HOME="$1/station/config" TMPDIR="$1/station/tmp"
         shift 2
         exec "$@"' sh "$root" "$name" "$@"

@@ -47,7 +47,7 @@ Partial Public Class Hub
     End Function
 
 #Region " Start and stop "
-    ''' <summary>Starts every layer; throws when the pipe cannot be served.</summary>
+    ''' <summary>Starts every layer and the Pulse.</summary>
     Public Sub Start()
         If Not Licence.Fetch.IsValid Then
             traceSource.TraceEvent(TraceEventType.Warning, 0, "Hub: no valid licence, running with an empty site id")

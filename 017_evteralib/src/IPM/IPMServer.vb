@@ -79,6 +79,8 @@ Namespace IPM
             Try
                 Using pipeServer As New ManagedPipes.ManagedPipe(Me.PipeName, ManagedPipes.ManagedPipeType.Server, ManagedPipes.BlockingMode.Blocking, _TotalNumberOfListeners, 4096UI, 4096UI)
                     pipeServer.OpenServer()
+                    ' Disposed before the pipe was open: Close found no pipe to connect to.
+                    If _wantToClose Then Return
                     myTraceSource.TraceEvent(TraceEventType.Verbose, 0, "IPMS RECV > Opened pipe {0}", PipeName)
 
                     Dim bError As Boolean = False

@@ -307,7 +307,7 @@ Partial Public Class Hub
         traceSource.TraceEvent(TraceEventType.Information, 0, "Hub: instance {0} of {1} ended", pid, sid)
     End Sub
 
-    ''' <summary>Every logon session of this station and of the stations heard from.</summary>
+    ''' <summary>Every logon session of this station and of the other stations heard from.</summary>
     Private Function Colleagues() As ColleagueList
         Dim result As New ColleagueList
         SyncLock _sessions
@@ -315,7 +315,7 @@ Partial Public Class Hub
                 result.Add(New ColleagueListEntry(station_settings.Fetch.DeviceId, ls))
             Next
         End SyncLock
-        For Each s In Stations.CopyForEnum.Values
+        For Each s In Stations.CopyForEnum.Values.Where(Function(st) Not st.ID.Equals(station_settings.Fetch.DeviceId))
             For Each ls In s.LogonSessions.Values
                 result.Add(New ColleagueListEntry(s.ID, ls))
             Next

@@ -242,9 +242,9 @@ Partial Class MainForm
         resources.ApplyResources(PanicButton, "PanicButton")
         PanicButton.HeartCount = Integer.MaxValue
         PanicButton.Name = "PanicButton"
-        PanicButton.OperationalStatus = evtera.control.lib.ResizablePanicButton.OperationalStates.Red
+        PanicButton.OperationalStatus = evtera.control.lib.ResizablePanicButton.OperationalStates.LicenceInvalid
         PanicButton.PeriodToShowAttendingImage = 0
-        PanicButton.Phase = evtera.lib.Emergency.Phases.Axe_Over
+        PanicButton.Phase = evtera.lib.Emergency.Phases.AllClear
         ' 
         ' SysTrayIcon
         ' 

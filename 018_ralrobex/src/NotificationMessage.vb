@@ -76,7 +76,6 @@ Public Class NotificationMessage
         Return New NotificationMessage(Keys.NoLicenceAskAdministrator, My.Resources.localisable.MainForm_NoLicenceAskAdministrator_Message_Caption, My.Resources.localisable.MainForm_NoLicenceAskAdministrator_Message_Text, ToolTipIcon.Warning)
     End Function
     Public Shared Function LicenceExpired(d As Date) As NotificationMessage
-        ArgumentNullException.ThrowIfNull(d, "d")
 
         ' The date uses the CurrentUICulture long date pattern, matching the language of the
         ' resources, while ButtonTriggered title-cases with CurrentCulture.
@@ -84,19 +83,16 @@ Public Class NotificationMessage
         Return New NotificationMessage(Keys.LicenceExpired, My.Resources.localisable.MainForm_LicenceHasExpired_Message_Caption, messageBody, ToolTipIcon.Warning)
     End Function
     Public Shared Function LicenceExpiredAskAdministrator(d As Date) As NotificationMessage
-        ArgumentNullException.ThrowIfNull(d, "d")
 
         Dim messageBody = String.Format(My.Resources.localisable.MainForm_LicenceHasExpiredAskAdministrator_Message_Text, d.ToString(Globalization.CultureInfo.CurrentUICulture.DateTimeFormat.LongDatePattern))
         Return New NotificationMessage(Keys.LicenceExpiredAskAdministrator, My.Resources.localisable.MainForm_LicenceHasExpiredAskAdministrator_Message_Caption, messageBody, ToolTipIcon.Warning)
     End Function
     Public Shared Function LicenceExpiresSoon(d As Date) As NotificationMessage
-        ArgumentNullException.ThrowIfNull(d, "d")
 
         Dim messageBody = String.Format(My.Resources.localisable.MainForm_LicenceExpiresSoon_Message_Text, d.ToString(Globalization.CultureInfo.CurrentUICulture.DateTimeFormat.LongDatePattern))
         Return New NotificationMessage(Keys.LicenceExpiresSoon, My.Resources.localisable.MainForm_LicenceExpiresSoon_Message_Caption, messageBody, ToolTipIcon.Warning)
     End Function
     Public Shared Function LicenceExpiresSoonAskAdministrator(d As Date) As NotificationMessage
-        ArgumentNullException.ThrowIfNull(d, "d")
 
         Dim messageBody = String.Format(My.Resources.localisable.MainForm_LicenceExpiresSoonAskAdministrator_Message_Text, d.ToString(Globalization.CultureInfo.CurrentUICulture.DateTimeFormat.LongDatePattern))
         Return New NotificationMessage(Keys.LicenceExpiresSoonAskAdministrator, My.Resources.localisable.MainForm_LicenceExpiresSoonAskAdministrator_Message_Caption, messageBody, ToolTipIcon.Warning)
@@ -109,13 +105,13 @@ Public Class NotificationMessage
     End Function
     Public Shared Function AssumedLocationName(locName As String) As NotificationMessage
         ' Nothing is rejected, but an empty location name is passed to String.Format as is.
-        ArgumentNullException.ThrowIfNull(locName, "locName")
+        If locName Is Nothing Then Throw New ArgumentNullException("locName")
 
         Dim messageBody = String.Format(My.Resources.localisable.MainForm_AssumedLocationName_Message_Text, locName)
         Return New NotificationMessage(Keys.AssumedLocationName, My.Resources.localisable.MainForm_AssumedLocationName_Message_Caption, messageBody, ToolTipIcon.Info)
     End Function
     Public Shared Function AssumedLocationNameButYouCannotChange(locName As String) As NotificationMessage
-        ArgumentNullException.ThrowIfNull(locName, "locName")
+        If locName Is Nothing Then Throw New ArgumentNullException("locName")
 
         Return New NotificationMessage(Keys.AssumedLocationNameButYouCannotChange, My.Resources.localisable.MainForm_AssumedLocationNameButYouCannotChange_Message_Caption, String.Format(My.Resources.localisable.MainForm_AssumedLocationNameButYouCannotChange_Message_Text, locName), ToolTipIcon.Info)
     End Function
@@ -132,8 +128,8 @@ Public Class NotificationMessage
         Return New NotificationMessage(Keys.MissingAlertTypeImagery, My.Resources.localisable.MainForm_MissingAlertTypeImage_Message_Caption, My.Resources.localisable.MainForm_MissingAlertTypeImage_Message_Text, ToolTipIcon.Warning)
     End Function
     Public Shared Function AlertTypeNoLongerAvailable(previousAlertTypeKey As String, replacementAlertTypeKey As String) As NotificationMessage
-        ArgumentNullException.ThrowIfNull(previousAlertTypeKey, "previousAlertTypeKey")
-        ArgumentNullException.ThrowIfNull(replacementAlertTypeKey, "replacementAlertTypeKey")
+        If previousAlertTypeKey Is Nothing Then Throw New ArgumentNullException("previousAlertTypeKey")
+        If replacementAlertTypeKey Is Nothing Then Throw New ArgumentNullException("replacementAlertTypeKey")
 
         ' Each caption falls back to its raw key when site settings no longer list it, which
         ' is the expected case for the previous key: a vanished key "old" is shown as "old",
@@ -159,25 +155,25 @@ Public Class NotificationMessage
     ''' informs.
     ''' </summary>
     Public Shared Function AttemptToTriggerWhenInReceiveOnlyMode(locName As String) As NotificationMessage
-        ArgumentNullException.ThrowIfNull(locName, "locName")
+        If locName Is Nothing Then Throw New ArgumentNullException("locName")
 
         Dim messageBody = String.Format(My.Resources.localisable.MainForm_AttemptToTriggerWhenInReceiveOnlyMode_Message_Text, locName)
         Return New NotificationMessage(Keys.AttemptToTriggerWhenInReceiveOnlyMode, My.Resources.localisable.MainForm_AttemptToTriggerWhenInReceiveOnlyMode_Message_Caption, messageBody, ToolTipIcon.Warning)
     End Function
     Public Shared Function ButtonTriggered(alertType As custom_alert) As NotificationMessage
-        ArgumentNullException.ThrowIfNull(alertType, "alertType")
+        If alertType Is Nothing Then Throw New ArgumentNullException("alertType")
         Dim messageBody As String
         ' Any SourceOfTip value other than the three cases below leaves messageBody Nothing,
         ' and a ButtonTriggered message with that body is still returned.
         Select Case alertType.SourceOfTipWhenTriggered
-            Case custom_alert.SourceOfTip.SilentNotification
+            Case custom_alert.SourceOfTip.None
                 ' Silent replaces the ButtonTriggered key, caption and icon entirely.
                 Return Silent()
 
-            Case custom_alert.SourceOfTip.DefaultEVTERAEverythingUnderControl
+            Case custom_alert.SourceOfTip.ResourceFile
                 messageBody = My.Resources.localisable.MainForm_TipWhenTriggered_Text
 
-            Case custom_alert.SourceOfTip.CustomString
+            Case custom_alert.SourceOfTip.Configuration
                 ' TipWhenTriggered is a composite format string whose {0} gets the title-cased
                 ' display name: "fire in kitchen" becomes "Fire In Kitchen", while an all-caps
                 ' word such as "ICU" stays as it is. A stray brace in the custom text makes
@@ -195,16 +191,16 @@ Public Class NotificationMessage
     ''' type can be silent in one case and announced in the other.
     ''' </summary>
     Public Shared Function ButtonTriggeredButAssistanceUnavailable(alertType As custom_alert) As NotificationMessage
-        ArgumentNullException.ThrowIfNull(alertType, "alertType")
+        If alertType Is Nothing Then Throw New ArgumentNullException("alertType")
         Dim messageBody As String
         Select Case alertType.SourceOfTipWhenTriggeredIfColleaguesUnavailable
-            Case custom_alert.SourceOfTip.SilentNotification
+            Case custom_alert.SourceOfTip.None
                 Return Silent()
 
-            Case custom_alert.SourceOfTip.DefaultEVTERAEverythingUnderControl
+            Case custom_alert.SourceOfTip.ResourceFile
                 messageBody = My.Resources.localisable.MainForm_TipWhenTriggeredIfColleaguesUnavailable_Text
 
-            Case custom_alert.SourceOfTip.CustomString
+            Case custom_alert.SourceOfTip.Configuration
                 messageBody = String.Format(alertType.TipWhenTriggeredIfColleaguesUnavailable, _
                                      Globalization.CultureInfo.CurrentCulture.TextInfo.ToTitleCase(alertType.DisplayName))
         End Select

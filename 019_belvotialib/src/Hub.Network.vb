@@ -160,6 +160,7 @@ Partial Public Class Hub
         Dim ism As IInterStationMessage = ToStationMessage(msg)
         BroadcastLater(ism)
         If Master.IsMe Then RelayToSubnets(ism)
+        SendToBridge(ism)
     End Sub
 
     ''' <summary>The ISM form of a local client's alert, attend or all clear.</summary>
@@ -244,6 +245,7 @@ Partial Public Class Hub
                 Case ISM.ISM.MessageType.Emergency, ISM.ISM.MessageType.AttendingEmergency, ISM.ISM.MessageType.EmergencyOver
                     SendToInstances(ToInstanceMessage(msg))
                     If Master.IsMe AndAlso (CObj(msg).HeaderFlags And ISM.ISM.Options.RelayedFromSubnet) = 0 Then RelayToSubnets(msg)
+                    If Master.IsMe Then SendToBridge(msg)
                 Case ISM.ISM.MessageType.Relay
                     Dim r = CType(msg, Relay)
                     e.MsgOut = AckRelay.Prepare(r.ID)
@@ -252,6 +254,8 @@ Partial Public Class Hub
                     BroadcastLater(r.Message)
                 Case ISM.ISM.MessageType.RequestLicence
                     OfferLicence(e.FromIP.Address, CType(msg, RequestLicence).ReplyPort)
+                Case ISM.ISM.MessageType.Count
+                    HeardBridgeCount(CType(msg, ISM.Message.Count))
                 Case ISM.ISM.MessageType.Refresh
                     ApplyRefresh(CType(msg, ISM.Message.Refresh))
                 Case ISM.ISM.MessageType.HelloSubnet

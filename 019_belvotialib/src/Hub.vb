@@ -42,10 +42,6 @@ Partial Public Class Hub
     Private _ipmServer As IPMServer
     Private _pulseTimer As Threading.Timer
 
-    Public Function BridgeStatus() As String
-        Return If(site_settings.Fetch.SuppressConnectionToBridge, "Suppressed", "Not connected")
-    End Function
-
 #Region " Start and stop "
     ''' <summary>Starts every layer and the Pulse.</summary>
     Public Sub Start()
@@ -83,6 +79,7 @@ Partial Public Class Hub
                 _ipmServer = Nothing
             Case Layers.Physical
                 StopNetwork()
+                StopBridge()
         End Select
     End Sub
 
@@ -102,6 +99,7 @@ Partial Public Class Hub
             healthy = False
         End Try
         RaiseEvent Pulse(Me, New PulseEventArgs(healthy))
+        TendBridge()
     End Sub
 #End Region
 
@@ -231,7 +229,7 @@ Partial Public Class Hub
                     If _sessions.TryGetValue(sid, ls) Then ls.LastActivity = Date.Now.AddSeconds(-CType(msg, IPMMessage.LastUserActivity).SecsSinceLastActivity)
                 End SyncLock
             Case TypeOf msg Is IPMMessage.GetColleagueList
-                Return IPMMessage.AckGetColleagueList.Prepare(Colleagues(), 0)
+                Return IPMMessage.AckGetColleagueList.Prepare(Colleagues(), StationsViaBridge)
             Case TypeOf msg Is IPMMessage.GetStatus
                 Return IPMMessage.AckGetStatus.Prepare(Master.Address, Master.Joker)
             Case TypeOf msg Is IPMMessage.PinMaster

@@ -94,7 +94,7 @@ Partial Public Class Hub
     Private Sub OnPulseTimer(state As Object)
         Dim healthy As Boolean
         Try
-            healthy = MyNetwork.GetInstance.IsAvailable
+            healthy = MyNetwork.GetInstance.IsAvailable AndAlso PeersHeard()
         Catch ex As Exception
             healthy = False
         End Try
@@ -235,7 +235,7 @@ Partial Public Class Hub
             Case TypeOf msg Is IPMMessage.PinMaster
                 Dim j = Joker.Play(CType(msg, IPMMessage.PinMaster).Duration)
                 j.Save()
-                If Master.IsMe Then Master.Joker = j
+                TakeMaster()
             Case TypeOf msg Is IPMMessage.Refresh
                 Refresh(CType(msg, IPMMessage.Refresh).Options)
             Case TypeOf msg Is IPMMessage.SetLicence

@@ -1,4 +1,4 @@
-''' <summary>The Hub's periodic health signal: Healthy while the network is up.</summary>
+''' <summary>The Hub's periodic health signal: Healthy while the network is up and stations (its own broadcasts included) are heard.</summary>
 Public Class PulseEventArgs
     Inherits EventArgs
 

@@ -184,6 +184,48 @@ Public Class HubTests
         Assert.Null(New IPMClient(IPMHelper.IPM_PIPENAME_INTO_SERVICE) With {.ConnectTimeout = 500}.Send(GetStatus.Prepare))
     End Sub
 
+    ''' <summary>The other requests of a registered client, and what they change.</summary>
+    <Fact>
+    Public Sub StatusActivityMasterAndSettingsRequestsAreServed()
+        StartHub()
+        Client(PidA)
+        Register(PidA, Alice, "alice")
+        Dim changes As Integer = 0
+        AddHandler Hub.SettingsChanged, Sub(s, e) changes += 1
+
+        Dim getStatus = Message.GetStatus.Prepare()
+        getStatus.ProcessId = PidA
+        Assert.IsType(Of AckGetStatus)(Service.Send(getStatus))
+
+        Dim activity = LastUserActivity.Prepare(Alice, 600)
+        activity.ProcessId = PidA
+        Assert.True(Assert.IsType(Of Ack)(Service.Send(activity)).IsOk)
+        Dim getColleagues = GetColleagueList.Prepare(Alice)
+        getColleagues.ProcessId = PidA
+        Assert.InRange(Assert.IsType(Of AckGetColleagueList)(Service.Send(getColleagues)).Colleagues.Single.SecsSinceLastActivity, 595, 605)
+
+        Dim pin = PinMaster.Prepare(TimeSpan.FromMinutes(30))
+        pin.ProcessId = PidA
+        Assert.True(Assert.IsType(Of Ack)(Service.Send(pin)).IsOk)
+        Assert.True(Joker.FromFile.InPlay)
+
+        ' a site configuration older than the one in place is not taken; a newer one is
+        Dim site = site_settings.Fetch
+        site.Name = "Pushed"
+        Dim setSite = SetSiteConfiguration.Prepare(site.ToXML, site.LastWriteTime.ToUniversalTime.AddDays(-1))
+        setSite.ProcessId = PidA
+        Assert.True(Assert.IsType(Of Ack)(Service.Send(setSite)).IsOk)
+        site_settings.ForceRefresh()
+        Assert.NotEqual("Pushed", site_settings.Fetch.Name)
+        setSite.LastModified = Date.UtcNow.AddMinutes(1)
+        Assert.True(Assert.IsType(Of Ack)(Service.Send(setSite)).IsOk)
+        Assert.Equal("Pushed", site_settings.Fetch.Name)
+        Dim stationChanged = SettingsChanged.Prepare(Misc.Files.Station, "")
+        stationChanged.ProcessId = PidA
+        Assert.True(Assert.IsType(Of Ack)(Service.Send(stationChanged)).IsOk)
+        Assert.Equal(2, changes)
+    End Sub
+
     ''' <summary>Without a licence the Hub runs (empty site id); a refresh asks the licence server,
     ''' whose stand-in refuses, and the licence stays as it was.</summary>
     <Fact>

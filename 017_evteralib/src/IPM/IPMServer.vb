@@ -31,6 +31,9 @@ Namespace IPM
         ''' A handler that throws is ignored, so error reporting never ends the listening loop.
         ''' </summary>
         Private Sub RaiseErrorEvent(ex As Exception)
+            ' Once disposed nothing is reported: a process that ends just after Dispose aborts the
+            ' listener before Close's connection has woken it.
+            If _wantToClose Then Return
             Try
                 RaiseEvent OnErrorEvent(Me, New InterProcessMessageErrorEventArgs(ex))
             Catch

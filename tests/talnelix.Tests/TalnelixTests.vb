@@ -1,0 +1,63 @@
+Imports System.IO
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>talnelix run as its users run it: commands typed at its prompt, or one on its command line.</summary>
+Public Class TalnelixTests
+
+    Private Shared Function DeviceId(listing As String) As String
+        Return Regex.Match(listing, "My Device Id: (\S+)").Groups(1).Value
+    End Function
+
+    <Fact>
+    Public Sub CommandsAtThePromptStartListRefreshRegenTraceAndStopTheHub()
+        Using station As New Station, talnelix = station.Start("talnelix.exe")
+            Dim pipe = Path.Combine(station.Pipes, "CoreFxPipe_Obrenix.EVTERA.IPM.0")
+            talnelix.WaitFor("belvotia> ")
+            Assert.Contains("Not started yet", talnelix.Command("LIST"))
+            Assert.Contains("Cannot view/modify TRACE settings until started", talnelix.Command("TRACE"))
+
+            Assert.DoesNotContain("Exception", talnelix.Command("START"))
+            Assert.True(File.Exists(pipe))
+            Dim list = talnelix.Command("LIST")
+            For Each heading In {"My Site:", "Master:", "Bridge:", "Subnet information available only at master", "No stations", "Alert Type"}
+                Assert.Contains(heading, list)
+            Next
+            Dim before = DeviceId(list)
+            Assert.Matches("^([0-9A-F]{2}-?){6}$", before)
+            Assert.DoesNotContain("Host Name", talnelix.Command("list switches"))
+
+            Assert.DoesNotContain("Exception", talnelix.Command("REGEN DEVICEID"))
+            Assert.NotEqual(before, DeviceId(talnelix.Command("LIST STATUS")))
+            Assert.Contains("Unrecognised option!", talnelix.Command("REGEN"))
+
+            Assert.DoesNotContain("Exception", talnelix.Command("REFRESH"))
+            Assert.DoesNotContain("Exception", talnelix.Command("REFRESH SITE"))
+            Assert.DoesNotContain("Exception", talnelix.Command("REFRESH LICENCE"))
+
+            Assert.Contains("Current trace level: Information", talnelix.Command("TRACE"))
+            Assert.Contains("Current trace level: Verbose", talnelix.Command("trace verbose"))
+            Assert.Contains("ERROR: Use syntax TRACE", talnelix.Command("TRACE LOUD"))
+            Assert.Contains("REGEN DEVICEID", talnelix.Command("?"))
+            Assert.Contains("Unrecognised command", talnelix.Command("QUIT NOW"))
+
+            talnelix.Command("STOP")
+            Assert.False(File.Exists(pipe))
+            Assert.Contains("Not started yet", talnelix.Command("LIST"))
+            talnelix.Type("exit")
+            Assert.True(talnelix.Process.WaitForExit(20000))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OneCommandOnTheCommandLineRunsAndEnds()
+        Using station As New Station
+            Dim output = station.Run("talnelix.exe", "HELP")
+            Assert.Contains("REFRESH SITE|LICENCE|*", output)
+            Assert.DoesNotContain("belvotia> ", output)
+            output = station.Run("talnelix.exe", "LIST", "STATUS")
+            Assert.Contains("Not started yet", output)
+            Assert.DoesNotContain("Exception", output)
+        End Using
+    End Sub
+End Class

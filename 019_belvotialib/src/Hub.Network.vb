@@ -109,10 +109,10 @@ Partial Public Class Hub
             End SyncLock
             If Master.IsMe Then
                 Broadcast(IAmMaster.Prepare(Joker.FromFile))
-                ReachSubnets()
             ElseIf Not Master.IsKnown Then
                 TakeMaster()
             End If
+            If Master.IsMe Then ReachSubnets()
         Catch ex As Exception
             traceSource.TraceEvent(TraceEventType.Error, 0, "Hub network timer: {0}", ex)
         End Try
@@ -315,7 +315,6 @@ Partial Public Class Hub
 
     Private Sub OfferLicence(address As IPAddress, port As Integer)
         Dim l = Licence.Fetch
-        If Not l.Exists Then Return
         ThreadPool.QueueUserWorkItem(
             Sub()
                 Try

@@ -81,7 +81,7 @@ Public Class MainForm
 
         Dim theUDPSender As New UDPOut(MyNetwork.GetInstance.IPAddress, 0)
         Try
-            Dim RequestLicenceMessage = ISM.Message.RequestLicence.Prepare(CUShort(_TCPListener.ClientEndPoint.Port))
+            Dim RequestLicenceMessage = belvotia.lib.ISM.Message.RequestLicence.Prepare(CUShort(_TCPListener.ClientEndPoint.Port))
             RequestLicenceMessage.SiteSpecific = True
             For Each AWellKnownPort In Constants.WellKnownPorts
                 Dim theDestination As New IPEndPoint(IPAddress.Broadcast, AWellKnownPort)
@@ -132,13 +132,13 @@ Public Class MainForm
     End Sub
 
     Private Sub HandleISMOfferLicence(e As InterStationMessageReceivedEventArgs)
-        Dim theMessage = CType(e.MsgIn, ISM.Message.OfferLicence)
+        Dim theMessage = CType(e.MsgIn, belvotia.lib.ISM.Message.OfferLicence)
         ShowThisLicence(theMessage.Licence)
     End Sub
 
     Private Sub InterStationMessageReceived(listener As Object, e As InterStationMessageReceivedEventArgs)
         Select Case True
-            Case TypeOf e.MsgIn Is ISM.Message.OfferLicence
+            Case TypeOf e.MsgIn Is belvotia.lib.ISM.Message.OfferLicence
                 HandleISMOfferLicence(e)
             Case Else
                 Return

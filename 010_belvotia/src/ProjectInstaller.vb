@@ -114,7 +114,8 @@ Imports evtera.lib
         ' Runs only after the base install has registered the service under this name. It is
         ' outside any Try, so a failure to start reaches the caller.
         Using ctlr As New ServiceProcess.ServiceController(Me.ServiceInstaller1.ServiceName)
-            ctlr.Start()
+            ' Mono has no service control manager (Start throws NotImplementedException): mono-service runs the service.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then Process.Start("mono-service", $"-l:{IO.Path.Combine(IO.Path.GetTempPath(), "belvotia.lock")} ""{fullPathToAssembly()}""") Else ctlr.Start()
         End Using
 
     End Sub

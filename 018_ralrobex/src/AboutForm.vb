@@ -10,15 +10,16 @@ Public Class AboutForm
     Private ReadOnly OK_Button As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Location = New Drawing.Point(315, 130)}
 
     Public Sub New(locationName As String, alertType As evtera.lib.Configuration.custom_alert)
-        Text = "About " & Application.ProductName
+        Dim theProgram = GetType(AboutForm).Assembly.GetName
+        Text = "About " & theProgram.Name
         ClientSize = New Drawing.Size(402, 165)
         FormBorderStyle = FormBorderStyle.FixedDialog
         MaximizeBox = False
         MinimizeBox = False
-        StartPosition = FormStartPosition.CenterParent
+        StartPosition = FormStartPosition.CenterScreen
         Picture.Image = My.Resources.nonlocalisable.aboutboxicon
         Dim alertText = If(alertType Is Nothing, My.Resources.localisable.AboutForm_AlertTypeLabel_ReceiveOnly, alertType.DisplayName)
-        DetailsLabel.Text = String.Format("{0}{1}Version {2}{1}{1}Location: {3}{1}Alert type: {4}", Application.ProductName, vbCrLf, Application.ProductVersion, locationName, alertText)
+        DetailsLabel.Text = String.Format("{0}{1}Version {2}{1}{1}Location: {3}{1}Alert type: {4}", theProgram.Name, vbCrLf, theProgram.Version, locationName, alertText)
         Controls.AddRange(New Control() {Picture, DetailsLabel, OK_Button})
         AcceptButton = OK_Button
     End Sub

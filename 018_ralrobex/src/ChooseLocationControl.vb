@@ -87,6 +87,7 @@ Public Class ChooseLocationControl
             TelephoneField.ReadOnly = Not mayModify
             LatitudeField.ReadOnly = Not mayModify
             LongitudeField.ReadOnly = Not mayModify
+            ShowDetails()
         End Set
     End Property
 

@@ -26,7 +26,7 @@ Public Class ChooseLocationForm
         FormBorderStyle = FormBorderStyle.FixedDialog
         MaximizeBox = False
         MinimizeBox = False
-        StartPosition = FormStartPosition.CenterParent
+        StartPosition = FormStartPosition.CenterScreen
         OK_Button.Location = New Drawing.Point(320, 292)
         Cancel_Button.Location = New Drawing.Point(405, 292)
         Controls.AddRange(New Control() {ChooseLocationControl1, OK_Button, Cancel_Button})

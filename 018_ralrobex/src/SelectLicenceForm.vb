@@ -29,9 +29,8 @@ Public Class SelectLicenceForm
             linktext = "here"
             Me.FreeTrialLabel.Text = "No activation code?  Click here to sign up for a free trial."
         End If
-        Dim l As New LinkLabel.Link()
-        l.Length = linktext.Length
-        l.Start = Me.FreeTrialLabel.Text.IndexOf(linktext)
+        ' Start and length through the constructor: Mono's Link throws on setting them while it has no owner.
+        Dim l As New LinkLabel.Link(Me.FreeTrialLabel.Text.IndexOf(linktext), linktext.Length)
         Me.FreeTrialLabel.Links.Add(l)
     End Sub
 

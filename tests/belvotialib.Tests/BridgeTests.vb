@@ -29,10 +29,14 @@ Public Class BridgeTests
     Public Sub New()
         _server.Start()
         Dim site = site_settings.Fetch
-        Dim url As New Uri("irc://127.0.0.1:" & _server.Port)
-        site.Bridge.URL = url
-        site.PrimaryBridge = url
-        site.AlternateBridge = url
+        ' the configured and primary bridges are down: the Hub falls back to the alternate
+        Dim closed As New TcpListener(IPAddress.Loopback, 0)
+        closed.Start()
+        Dim down As New Uri("irc://127.0.0.1:" & CType(closed.LocalEndpoint, IPEndPoint).Port)
+        closed.Stop()
+        site.Bridge.URL = down
+        site.PrimaryBridge = down
+        site.AlternateBridge = New Uri("irc://127.0.0.1:" & _server.Port)
         site.Persist()
     End Sub
 
@@ -76,13 +80,13 @@ Public Class BridgeTests
         Return Assert.IsType(Of AckGetColleagueList)(Service.Send(ask)).StationsViaBridge
     End Function
 
-    ''' <summary>H6: status, counts both ways, alerts to and from the bridge, the bridge suppressed.</summary>
+    ''' <summary>H6: the alternate bridge when the others are down, status, counts both ways, alerts to and from the bridge, the bridge suppressed.</summary>
     <Fact>
     Public Sub H6_TheMasterLinksItsClientsToTheBridge()
         StartHub()
         Dim client = Me.Client(Pid)
         Register(Pid, Alice, "alice")
-        Assert.True(Threading.SpinWait.SpinUntil(Function() Hub.BridgeStatus.StartsWith("joined #site"), 30000), Hub.BridgeStatus)
+        Assert.True(Threading.SpinWait.SpinUntil(Function() Hub.BridgeStatus.StartsWith("joined #site on irc://127.0.0.1:" & _server.Port), 30000), Hub.BridgeStatus)
 
         ' a newcomer hears the stations and the available responders of the Hub's subnet
         JoinAsMobile()

@@ -273,8 +273,10 @@ Public Class IRCBridge
                 Return String.Format("joined {0} on {1}; {2} Windows and {3} mobile stations via the bridge", _Channel, _Server, _VirtualStationCountW, _VirtualStationCountM)
             Case States.Disconnected
                 Return String.Format("disconnected{0}", If(_LastError Is Nothing, "", " (" & _Server.ToString & ": " & _LastError & ")"))
+            Case States.Joining
+                Return String.Format("joining {0} on {1}", _Channel, _Server)
             Case Else
-                Return String.Format("{0} {1} on {2}", _State.ToString.ToLowerInvariant, _Channel, _Server)
+                Return String.Format("connecting to {0}", _Server)
         End Select
     End Function
 

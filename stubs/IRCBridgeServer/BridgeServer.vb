@@ -1,5 +1,5 @@
 ' Stand-in for the vendor's bridge server, an IRC server (ircs:// on the internet), run on this
-' machine in plain IRC (irc://): NICK, USER, JOIN, PART, PRIVMSG to a channel, PING and QUIT. A
+' machine in plain IRC (irc://): NICK, USER, JOIN, PRIVMSG to a channel, PING and QUIT. A
 ' channel line goes to every other member of the channel, cut to the 512 bytes of an IRC line.
 Imports System.IO
 Imports System.Net
@@ -110,19 +110,9 @@ Public Class BridgeServer
                 Case "JOIN"
                     For Each channel In args(1).Split(","c)
                         c.Channels.Add(channel)
-                        Dim members = _connections.Where(Function(o) o.Channels.Contains(channel)).ToList
-                        For Each member In members
+                        For Each member In _connections.Where(Function(o) o.Channels.Contains(channel))
                             Send(member, c.Prefix & " JOIN " & channel)
                         Next
-                        Send(c, ":bridge 353 " & c.Nick & " = " & channel & " :" & String.Join(" ", members.Select(Function(o) o.Nick)))
-                        Send(c, ":bridge 366 " & c.Nick & " " & channel & " :End of /NAMES list.")
-                    Next
-                Case "PART"
-                    For Each channel In args(1).Split(","c)
-                        For Each member In _connections.Where(Function(o) o.Channels.Contains(channel))
-                            Send(member, c.Prefix & " PART " & channel)
-                        Next
-                        c.Channels.Remove(channel)
                     Next
                 Case "PRIVMSG"
                     Dim line = c.Prefix & " PRIVMSG " & args(1) & " :" & trailing
@@ -133,8 +123,6 @@ Public Class BridgeServer
                     Next
                 Case "QUIT"
                     Return False
-                Case Else
-                    Send(c, ":bridge 421 " & c.Nick & " " & command & " :Unknown command")
             End Select
         End SyncLock
         Return True

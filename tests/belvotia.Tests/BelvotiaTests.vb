@@ -18,7 +18,7 @@ Public Class BelvotiaTests
                 Assert.Contains("Registered with service", output)
                 Assert.Contains("COLLEAGUES", output)
 
-                Process.Start("kill", File.ReadAllText(lockFile).Trim).WaitForExit()
+                Process.Start("sh", $"-c ""kill $(cat {lockFile})""").WaitForExit()
                 Assert.True(service.Process.WaitForExit(30000), service.Output)
                 Assert.False(File.Exists(pipe))
                 Assert.DoesNotContain("Exception", service.Output)

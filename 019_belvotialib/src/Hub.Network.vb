@@ -52,6 +52,7 @@ Partial Public Class Hub
         If _udpIn IsNot Nothing Then Return
         Try
             MyNetwork.ForceRefresh()
+            If Not MyNetwork.GetInstance.IsAvailable Then Throw New InvalidOperationException("no usable network interface")
             Dim site = site_settings.Fetch
             Dim siteId = Licence.Fetch.SiteId
             _udpIn = New UDPIn(IPAddress.Any, site.UDPPort, siteId, If(site.UDPIgnoreDuplicates, New FilterByEP, Nothing))

@@ -34,11 +34,15 @@ Public Class Site
             Assert.True(p.ExitCode = 0, p.StandardError.ReadToEnd)
         End Using
         For Each s In stations
-            Dim data = Path.Combine(Root, s.Split(":"c)(0), "share", "Obrenix-Amps", "EVTERA3")
-            Directory.CreateDirectory(Path.Combine(data, "Logs"))
-            File.WriteAllText(Path.Combine(data, "site.xml"), siteXml)
+            Directory.CreateDirectory(Path.Combine(Data(s.Split(":"c)(0)), "Logs"))
+            File.WriteAllText(Path.Combine(Data(s.Split(":"c)(0)), "site.xml"), siteXml)
         Next
     End Sub
+
+    ''' <summary>The station's data folder (MyFolders.ApplicationData).</summary>
+    Public Function Data(station As String) As String
+        Return Path.Combine(Root, station, "share", "Obrenix-Amps", "EVTERA3")
+    End Function
 
     Private Function Script(args As IEnumerable(Of String)) As ProcessStartInfo
         Dim psi As New ProcessStartInfo("sh", String.Join(" ", {Path.Combine(AppContext.BaseDirectory, "stations.sh")}.Concat(args))) With {
@@ -198,10 +202,9 @@ Public Class NetworkTests
     End Function
 
     <Fact>
-    Public Sub AnAlertOnOneStationAppearsOnTheOtherAndTheAttendAndAllClearComeBack()
+    Public Sub AnAlertOnOneStationAppearsOnTheOtherTheAttendAndAllClearComeBackAndARefreshSpreads()
         Using site As New Site(SiteXml, "a:1", "b:1")
-            Hub(site, "a")
-            Hub(site, "b")
+            Dim a = Hub(site, "a"), b = Hub(site, "b")
             Dim alice = Client(site, "a", "Office"), bob = Client(site, "b", "Kitchen")
             alice.Type("emergency")
             Assert.Contains("@Office", bob.WaitFor("customalert.default in progress"))
@@ -209,6 +212,17 @@ Public Class NetworkTests
             Assert.Contains("@Kitchen is attending", alice.WaitFor("raised by"))
             alice.Type("over 1")
             bob.WaitFor("ASSISTANCE NO LONGER REQUIRED")
+
+            ' a newer site configuration that one station fetches reaches the other
+            Dim newer = Path.Combine(site.Root, "sites", "site.xml")
+            Directory.CreateDirectory(Path.GetDirectoryName(newer))
+            File.WriteAllText(newer, SiteXml("<name>Refreshed</name>"))
+            File.SetLastWriteTimeUtc(newer, Date.UtcNow.AddMinutes(1))
+            File.WriteAllText(Path.Combine(site.Data("a"), "global.xml"), "<global_settings><download_site_configuration_from>" &
+                New Uri(Path.Combine(site.Root, "sites")).AbsoluteUri & "/{siteid}/site.xml</download_site_configuration_from></global_settings>")
+            a.Command("REFRESH SITE")
+            b.WaitFor("settings refreshed by station")
+            Assert.Contains("<name>Refreshed</name>", File.ReadAllText(Path.Combine(site.Data("b"), "site.xml")))
         End Using
     End Sub
 

@@ -11,7 +11,8 @@ Imports System.Text
 Public Class Station
     Implements IDisposable
 
-    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, "station-" & Guid.NewGuid.ToString("N"))
+    ' Short: the pipes are Unix sockets, whose paths may be no longer than 107 bytes.
+    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, "station-" & Guid.NewGuid.ToString("N").Substring(0, 12))
 
     Public ReadOnly Property Data As String
         Get

@@ -17,7 +17,7 @@ Public Class TalnelixTests
             Assert.Contains("Not started yet", talnelix.Command("LIST"))
             Assert.Contains("Cannot view/modify TRACE settings until started", talnelix.Command("TRACE"))
 
-            Assert.DoesNotContain("Exception", talnelix.Command("START"))
+            Assert.Contains("Hub started", talnelix.Command("START"))
             Assert.True(File.Exists(pipe))
             Dim list = talnelix.Command("LIST")
             For Each heading In {"My Site:", "Master:", "Bridge:", "Subnet information available only at master", "No stations", "Alert Type"}
@@ -37,6 +37,8 @@ Public Class TalnelixTests
 
             Assert.Contains("Current trace level: Information", talnelix.Command("TRACE"))
             Assert.Contains("Current trace level: Verbose", talnelix.Command("trace verbose"))
+            ' the Hub's pulse (every 10 s) is traced at Verbose
+            talnelix.WaitFor("Hub.Pulse: Healthy=")
             Assert.Contains("ERROR: Use syntax TRACE", talnelix.Command("TRACE LOUD"))
             Assert.Contains("REGEN DEVICEID", talnelix.Command("?"))
             Assert.Contains("Unrecognised command", talnelix.Command("QUIT NOW"))

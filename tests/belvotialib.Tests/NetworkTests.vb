@@ -19,7 +19,7 @@ Public Class Site
     Implements IDisposable
 
     Private Const CLONE_NEWNET As Integer = &H40000000
-    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, "site-" & Guid.NewGuid.ToString("N"))
+    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, "site-" & Guid.NewGuid.ToString("N").Substring(0, 8))
     Private ReadOnly _prefix As String = "evt" & New Random().Next(100000, 999999)
     Private ReadOnly _programs As New List(Of StationProgram)
 

@@ -20,7 +20,7 @@ Public Class TalnelixTests
             Assert.Contains("Hub started", talnelix.Command("START"))
             Assert.True(File.Exists(pipe))
             Dim list = talnelix.Command("LIST")
-            For Each heading In {"My Site:", "Master:", "Bridge:", "Subnet information available only at master", "No stations", "Alert Type"}
+            For Each heading In {"My Site:", "Master:", "Bridge:", "# Subnet", "Host Name", "Alert Type"}
                 Assert.Contains(heading, list)
             Next
             Dim before = DeviceId(list)

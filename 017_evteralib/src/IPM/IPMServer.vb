@@ -126,6 +126,9 @@ Namespace IPM
 
                         Catch EIO As IO.IOException
                             ' maybe means that client closed connection
+                        Catch ex As Threading.ThreadAbortException
+                            ' Mono aborts the listener when the process ends: like a close, not an error.
+                            _wantToClose = True
                         Catch ex As Exception
                             ' Any non-IO failure ends the loop, disposes the pipe and stops the
                             ' server listening.

@@ -189,7 +189,7 @@ Partial Public Class Hub
             (site_settings.Fetch.Locations.TryGetValue(locationName, l) OrElse station_settings.Fetch.Locations.TryGetValue(locationName, l)) Then
             Return l.GroupId
         End If
-        Return 0
+        Return group.Default.Id
     End Function
 
     Private Sub OnInterProcessError(sender As Object, e As InterProcessMessageErrorEventArgs)

@@ -37,6 +37,7 @@ Public Class BridgeTests
         site.Bridge.URL = down
         site.PrimaryBridge = down
         site.AlternateBridge = New Uri("irc://127.0.0.1:" & _server.Port)
+        site.SuppressConnectionToBridge = False
         site.Persist()
     End Sub
 

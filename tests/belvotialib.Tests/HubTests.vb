@@ -35,6 +35,8 @@ Public MustInherit Class WithAHub
         Dim port = CUShort(20000 + New Random().Next(20000))
         site.UDPPort = port
         site.TCPPort = port
+        ' no bridge: the default site's are the vendor's servers
+        site.SuppressConnectionToBridge = True
         site.Persist()
     End Sub
 

@@ -1,7 +1,9 @@
 Imports System.IO
 Imports System.Reflection
+Imports System.Runtime.InteropServices
 Imports evtera.CA20011
 Imports evtera.lib
+Imports evtera.lib.Configuration
 Imports Xunit
 
 ''' <summary>
@@ -60,6 +62,72 @@ Public Class MainFormTests
             Assert.True(form.IsDisposed)
         End Using
         Assert.Equal({"Warning", "Warning"}, captions)
+    End Sub
+
+    <DllImport("libc", SetLastError:=True)>
+    Private Shared Function setns(fd As Integer, nstype As Integer) As Integer
+    End Function
+
+    Private Shared Function Stations(prefix As String, ParamArray args As String()) As Process
+        Dim psi As New ProcessStartInfo("sh", String.Join(" ", args.Prepend(Path.Combine(AppContext.BaseDirectory, "stations.sh")))) With {.UseShellExecute = False, .RedirectStandardInput = True}
+        psi.EnvironmentVariables("EVTERA_NETNS") = prefix
+        Return Process.Start(psi)
+    End Function
+
+    ''' <summary>
+    ''' Two stations of site 10001 (examples/stations/stations.sh, as root): a Hub (talnelix) on one, the
+    ''' dialog on the other, run on a thread in that station's network namespace. Their licences hold
+    ''' the site id alone, so the one offered is shown as insufficient.
+    ''' </summary>
+    <Fact>
+    Public Sub AskingColleaguesShowsTheLicenceTheHubOfAnotherStationOffers()
+        Dim prefix = "ca" & New Random().Next(100000, 999999), site = Path.Combine(_root, "site")
+        Stations(prefix, "up", site, "a:1", "b:1").WaitForExit()
+        Dim hub As Process = Nothing
+        Try
+            For Each s In {"a", "b"}
+                Dim data = Directory.CreateDirectory(Path.Combine(site, s, "share", "Obrenix-Amps", "EVTERA3", "Logs")).Parent.FullName
+                File.Copy(Path.Combine(AppContext.BaseDirectory, "site.xml"), Path.Combine(data, "site.xml"))
+                File.WriteAllBytes(Path.Combine(data, "licence.dat"), New Licence With {.SiteId = New SiteId("10001")}.ToBytes(Licence.ProtectionMeasure.LocalStorage))
+            Next
+            hub = Stations(prefix, "run", site, "a", "env", "MONO_IOMAP=all", "mono", Path.Combine(AppContext.BaseDirectory, "talnelix.exe"))
+            hub.StandardInput.WriteLine("START")
+            Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(site, "b", "share"))
+            station_settings.ForceRefresh()
+            site_settings.ForceRefresh()
+            Dim found As String = Nothing
+            Dim ui As New Threading.Thread(
+                Sub()
+                    Using ns = File.OpenRead($"/var/run/netns/{prefix}-b")
+                        If setns(ns.SafeFileHandle.DangerousGetHandle.ToInt32, &H40000000) <> 0 Then Return
+                    End Using
+                    Using form As New MainForm
+                        form.Show()
+                        Dim label = Friendly(Of Label)(form, "LicenceIFoundLbl")
+                        Dim deadline = Date.Now.AddSeconds(40), askAgain = Date.Now
+                        Do Until label.Text.StartsWith("Ignored") OrElse Date.Now > deadline
+                            ' asked again until the Hub has started and answers
+                            If Date.Now >= askAgain Then
+                                GetType(MainForm).GetMethod("LicenceIFoundLbl_DoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, {Nothing, EventArgs.Empty})
+                                askAgain = Date.Now.AddSeconds(3)
+                            End If
+                            Application.DoEvents()
+                            Threading.Thread.Sleep(50)
+                        Loop
+                        found = label.Text
+                    End Using
+                End Sub)
+            ui.SetApartmentState(Threading.ApartmentState.STA)
+            ui.Start()
+            ui.Join()
+            Assert.Equal("Ignored 10001 - insufficient", found)
+        Finally
+            If hub IsNot Nothing Then
+                hub.StandardInput.WriteLine("QUIT")
+                If Not hub.WaitForExit(10000) Then hub.Kill()
+            End If
+            Stations(prefix, "down", site).WaitForExit()
+        End Try
     End Sub
 
     <Fact>

@@ -530,15 +530,16 @@ Partial Public Class MainForm
     Private Sub RaiseLocalEmergency()
         If _localEmergency IsNot Nothing AndAlso _localEmergency.Active Then Exit Sub
 
+        If _locationController.IsReceiveOnly Then
+            QueueNotification(NotificationMessage.AttemptToTriggerWhenInReceiveOnlyMode(_locationController.LocationName))
+            Exit Sub
+        End If
+
         RefreshAppearance()
-        Select Case PanicButton.OperationalStatus
-            Case ResizablePanicButton.OperationalStates.LicenceInvalid, ResizablePanicButton.OperationalStates.LicenceExpired
-                QueueLicenceNotification()
-                Exit Sub
-            Case ResizablePanicButton.OperationalStates.ReceiveOnly
-                QueueNotification(NotificationMessage.AttemptToTriggerWhenInReceiveOnlyMode(_locationController.LocationName))
-                Exit Sub
-        End Select
+        If PanicButton.OperationalStatus <> ResizablePanicButton.OperationalStates.Good Then
+            QueueLicenceNotification()
+            Exit Sub
+        End If
 
         If _IPMClient Is Nothing Then
             QueueNotification(NotificationMessage.ConnectionToServiceFailed())

@@ -72,7 +72,7 @@ Public Module InstallUtil
     End Function
 
     Function Main(args As String()) As Integer
-        If args.Length = 0 OrElse args.Last().StartsWith("/") Then
+        If args.Length = 0 OrElse Not IO.File.Exists(args.Last()) Then
             Console.Error.WriteLine("usage: InstallUtil.exe [/u] [/name=value ...] <assembly>")
             Return 1
         End If

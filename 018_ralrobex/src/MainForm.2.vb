@@ -697,8 +697,12 @@ Partial Public Class MainForm
         If _IPMClient IsNot Nothing Then
             Dim reply = TryCast(_IPMClient.Send(IPM.Message.GetColleagueList.Prepare), IPM.Message.AckGetColleagueList)
             If reply Is Nothing Then
+                ' The Hub is gone or has forgotten this instance: register again when it answers.
                 If _serviceStatus <> ServiceStatus.Disconnected Then QueueNotification(NotificationMessage.ConnectionToServiceFailed())
                 _serviceStatus = ServiceStatus.Disconnected
+                _IPMServer.Dispose()
+                _IPMServer = Nothing
+                _IPMClient = Nothing
             Else
                 _serviceStatus = ServiceStatus.Connected
                 Dim available = reply.Colleagues.Cast(Of ColleagueListEntry).Count(

@@ -41,6 +41,13 @@ Public Class MainFormTests
             Friendly(Of Object)(form, "Timer1_Tick", form, EventArgs.Empty)
             Assert.Equal(1, button.HeartCount)
 
+            ' A Hub started again has forgotten the button: it registers again.
+            desk.Hub.Command("STOP")
+            desk.Hub.Command("START")
+            Friendly(Of Object)(form, "Timer1_Tick", form, EventArgs.Empty)
+            Friendly(Of Object)(form, "Timer1_Tick", form, EventArgs.Empty)
+            desk.Hub.WaitFor($"instance {Process.GetCurrentProcess.Id} of {MySession.SID} registered")
+
             ' Raising is tried up to the licence check: the menu item is off and nothing is sent.
             Assert.False(Friendly(Of ToolStripMenuItem)(form, "TriggerEmergencyToolStripMenuItem").Enabled)
             Friendly(Of Object)(form, "_hotkeyMonitor_Trigger", form, EventArgs.Empty)

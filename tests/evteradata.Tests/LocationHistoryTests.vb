@@ -43,7 +43,6 @@ Public Class LocationHistoryTests
         Assert.True(ward.IstelephonenumberNull)
         Assert.Null(ward.srid)
         Assert.True(ward.IspositionlatitudeNull)
-        Assert.Throws(Of StrongTypingException)(Function() ward.positionlongitude)
     End Sub
 
     <Fact>

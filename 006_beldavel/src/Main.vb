@@ -939,7 +939,7 @@ Module Main
             Return
         End If
 
-        ' Upper-cased before parsing. NotSet marks an unrecognised mode.
+        ' Upper-cased before parsing. Unknown marks an unrecognised mode.
         Dim newMode As evtera.lib.Misc.Classifications = Classification.StringToEnum(arguments(1).ToUpper)
 
         If newMode = evtera.lib.Misc.Classifications.Unknown Then

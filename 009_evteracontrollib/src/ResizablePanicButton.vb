@@ -37,7 +37,7 @@ Public Class ResizablePanicButton
       Dim oldPhase = _phase
       _phase = value
 
-      ' The animation restarts only on entry to Activating. Setting Activating again keeps the
+      ' The animation restarts only on entry to Raised. Setting Raised again keeps the
       ' current stage.
       If value = Phases.Raised And oldPhase <> Phases.Raised Then ResetAnimation()
       RefreshAppearance()
@@ -211,7 +211,7 @@ Public Class ResizablePanicButton
 
     Dim paintBounds = System.Drawing.Rectangle.Round(e.Graphics.ClipBounds)
 
-    ' The overlay is drawn only for Activating with colleagues and for OperationEnded. Other
+    ' The overlay is drawn only for Raised with colleagues and for AllClear. Other
     ' phases that pass this test only get the tooltip.
     If (_phase = Phases.Raised AndAlso _heartCount > 0) OrElse (_phase <> Phases.Responding AndAlso _phase <> Phases.Raised) Then
       If _customAlert IsNot Nothing Then

@@ -114,7 +114,7 @@ Public Class Running
     ''' <summary>
     ''' Waits until the output written since the last wait holds the text; returns that output.
     ''' </summary>
-    Public Function WaitFor(text As String, Optional timeoutMs As Integer = 20000) As String
+    Public Function WaitFor(text As String, Optional timeoutMs As Integer = 30000) As String
         Dim stopAt = Date.Now.AddMilliseconds(timeoutMs)
         Do
             Dim all = Output
@@ -133,6 +133,17 @@ Public Class Running
     Public Function Command(line As String, Optional prompt As String = "> ") As String
         Type(line)
         Return WaitFor(prompt)
+    End Function
+
+    ''' <summary>Repeats a command until what it writes holds text.</summary>
+    Public Function CommandUntil(line As String, text As String, Optional timeoutMs As Integer = 60000) As String
+        Dim stopAt = Date.Now.AddMilliseconds(timeoutMs)
+        Do
+            Dim result = Command(line)
+            If result.Contains(text) Then Return result
+            If Date.Now > stopAt Then Throw New TimeoutException($"'{text}' not seen in:{vbLf}{result}")
+            Threading.Thread.Sleep(500)
+        Loop
     End Function
 
     ''' <summary>Ends the input, waits for the program to end and returns all it wrote.</summary>

@@ -2,7 +2,6 @@ Imports System.Collections.Concurrent
 Imports System.IO
 Imports System.Net
 Imports System.Runtime.InteropServices
-Imports System.Text
 Imports System.Threading
 Imports belvotia.lib.ISM
 Imports belvotia.lib.ISM.Message
@@ -21,7 +20,7 @@ Public Class Site
     Private Const CLONE_NEWNET As Integer = &H40000000
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, "site-" & Guid.NewGuid.ToString("N").Substring(0, 8))
     Private ReadOnly _prefix As String = "evt" & New Random().Next(100000, 999999)
-    Private ReadOnly _programs As New List(Of StationProgram)
+    Private ReadOnly _programs As New List(Of Running)
 
     <DllImport("libc", SetLastError:=True)>
     Private Shared Function setns(fd As Integer, nstype As Integer) As Integer
@@ -52,8 +51,8 @@ Public Class Site
     End Function
 
     ''' <summary>Starts a program of the output folder with mono in the station.</summary>
-    Public Function Start(station As String, program As String) As StationProgram
-        Dim p As New StationProgram(Process.Start(Script({"run", Root, station, "env", "MONO_IOMAP=all", "mono", Path.Combine(AppContext.BaseDirectory, program)})))
+    Public Function Start(station As String, program As String) As Running
+        Dim p As New Running(Process.Start(Script({"run", Root, station, "env", "MONO_IOMAP=all", "mono", Path.Combine(AppContext.BaseDirectory, program)})))
         _programs.Add(p)
         Return p
     End Function
@@ -90,79 +89,6 @@ Public Class Site
     End Sub
 End Class
 
-''' <summary>A console program of a station: lines typed into it, and all it writes.</summary>
-Public Class StationProgram
-    Implements IDisposable
-
-    Private ReadOnly _process As Process
-    Private ReadOnly _output As New StringBuilder
-    Private _seen As Integer
-
-    Public Sub New(p As Process)
-        _process = p
-        For Each reader In {p.StandardOutput, p.StandardError}
-            Dim r = reader
-            Dim t As New Thread(
-                Sub()
-                    Dim c = r.Read()
-                    While c >= 0
-                        SyncLock _output
-                            _output.Append(ChrW(c))
-                        End SyncLock
-                        c = r.Read()
-                    End While
-                End Sub) With {.IsBackground = True}
-            t.Start()
-        Next
-    End Sub
-
-    Public Sub Type(line As String)
-        _process.StandardInput.WriteLine(line)
-        _process.StandardInput.Flush()
-    End Sub
-
-    ''' <summary>Waits until the output since the last wait holds text; returns that output.</summary>
-    Public Function WaitFor(text As String, Optional timeoutMs As Integer = 30000) As String
-        Dim stopAt = Date.Now.AddMilliseconds(timeoutMs)
-        Do
-            Dim all As String
-            SyncLock _output
-                all = _output.ToString
-            End SyncLock
-            Dim at = all.IndexOf(text, _seen, StringComparison.Ordinal)
-            If at >= 0 Then
-                Dim since = all.Substring(_seen, at + text.Length - _seen)
-                _seen = at + text.Length
-                Return since
-            End If
-            If Date.Now > stopAt Then Throw New TimeoutException($"'{text}' not seen in:{vbLf}{all.Substring(_seen)}")
-            Thread.Sleep(50)
-        Loop
-    End Function
-
-    ''' <summary>Types the line and returns what it wrote up to the next prompt.</summary>
-    Public Function Command(line As String) As String
-        Type(line)
-        Return WaitFor("> ")
-    End Function
-
-    ''' <summary>Repeats a command until what it writes holds text.</summary>
-    Public Function CommandUntil(line As String, text As String, Optional timeoutMs As Integer = 60000) As String
-        Dim stopAt = Date.Now.AddMilliseconds(timeoutMs)
-        Do
-            Dim result = Command(line)
-            If result.Contains(text) Then Return result
-            If Date.Now > stopAt Then Throw New TimeoutException($"'{text}' not seen in:{vbLf}{result}")
-            Thread.Sleep(500)
-        Loop
-    End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        If Not _process.HasExited Then _process.Kill()
-        _process.Dispose()
-    End Sub
-End Class
-
 ''' <summary>
 ''' Hubs (talnelix) and their clients (beldavel) on stations of one site, each station in its own
 ''' network namespace, on the site's ports.
@@ -177,7 +103,7 @@ Public Class NetworkTests
         Return File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "site.xml")).Replace("<site_settings>", "<site_settings>" & settings)
     End Function
 
-    Private Shared Function Hub(site As Site, station As String) As StationProgram
+    Private Shared Function Hub(site As Site, station As String) As Running
         Dim t = site.Start(station, "talnelix.exe")
         t.WaitFor("belvotia> ")
         t.Type("START")
@@ -186,7 +112,7 @@ Public Class NetworkTests
         Return t
     End Function
 
-    Private Shared Function Client(site As Site, station As String, location As String) As StationProgram
+    Private Shared Function Client(site As Site, station As String, location As String) As Running
         Dim c = site.Start(station, "beldavel.exe")
         c.WaitFor("Registered with service")
         c.WaitFor("beldavel> ")
@@ -195,7 +121,7 @@ Public Class NetworkTests
     End Function
 
     ''' <summary>What LIST STATUS says after "label:".</summary>
-    Private Shared Function Status(hub As StationProgram, label As String) As String
+    Private Shared Function Status(hub As Running, label As String) As String
         Dim listing = hub.Command("LIST STATUS")
         Dim at = listing.IndexOf(label & ":", StringComparison.Ordinal) + label.Length + 1
         Return listing.Substring(at, listing.IndexOf(vbLf, at) - at).Trim

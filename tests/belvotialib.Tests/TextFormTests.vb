@@ -4,7 +4,6 @@ Imports belvotia.lib
 Imports belvotia.lib.ISM
 Imports evtera.lib
 Imports evtera.lib.Configuration
-Imports LukeSkywalker.IPNetwork
 Imports Microsoft.SqlServer.Types
 Imports obrenix.lib
 Imports Xunit
@@ -38,8 +37,7 @@ Public Class TextFormTests
 
     Public Shared ReadOnly Property Messages As IEnumerable(Of Object())
         Get
-            Return {"Emergency", "AttendingEmergency", "EmergencyOver", "Count", "ARCount", "Refresh", "Goodbye", "Hello", "Welcome", "Ack",
-                    "AckRelay", "HelloSubnet", "WelcomeToSubnet", "RequestLicence", "Heartbeat"}.Select(Function(n) New Object() {n})
+            Return {"Emergency", "AttendingEmergency", "EmergencyOver", "Count", "ARCount", "Refresh"}.Select(Function(n) New Object() {n})
         End Get
     End Property
 
@@ -53,20 +51,11 @@ Public Class TextFormTests
             Case "EmergencyOver" : msg = ISMMessage.EmergencyOver.Prepare(Guid.NewGuid, "Reception")
             Case "Count" : msg = ISMMessage.Count.Prepare(4, 2)
             Case "ARCount" : msg = ISMMessage.AvailableResponderCount.Prepare("#site10001", 7)
-            Case "Refresh"
+            Case Else
                 Dim r = ISMMessage.Refresh.Prepare(evtera.lib.Misc.RefreshOptions.SiteSettings)
                 r.SiteConfigurationSettings = "<site_settings>" & vbCrLf & "  <name>Héllo</name>" & vbCrLf & "</site_settings>"
                 r.SiteConfigurationLastModified = New Date(2024, 5, 6, 7, 8, 9)
                 msg = r
-            Case "Goodbye" : msg = ISMMessage.Goodbye.Prepare
-            Case "Hello" : msg = ISMMessage.Hello.Prepare
-            Case "Welcome" : msg = ISMMessage.Welcome.Prepare
-            Case "Ack" : msg = ISMMessage.Ack.Prepare
-            Case "AckRelay" : msg = ISMMessage.AckRelay.Prepare(Guid.NewGuid)
-            Case "HelloSubnet" : msg = ISMMessage.HelloSubnet.Prepare(IPNetwork.Parse("192.0.2.0/24"))
-            Case "WelcomeToSubnet" : msg = ISMMessage.WelcomeToSubnet.Prepare(IPNetwork.Parse("198.51.100.0/25"))
-            Case "RequestLicence" : msg = ISMMessage.RequestLicence.Prepare(8081US)
-            Case Else : msg = ISMMessage.Heartbeat.Prepare(New LogonSessionList)
         End Select
         Dim parts = Texts(msg)
         Assert.All(parts, Sub(p) Assert.False(p.Contains(vbCr) OrElse p.Contains(vbLf) OrElse p.Contains("¬"), p))

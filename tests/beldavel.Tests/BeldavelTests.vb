@@ -18,7 +18,7 @@ Public Class BeldavelTests
     Private Shared Function StartConsole(station As Station, location As String) As Running
         Dim console = station.Start("beldavel.exe")
         Assert.Contains("Registered with service", console.WaitFor(Prompt))
-        Assert.Contains($"Location {location} is in group", console.Command("setlocationname " & location, Prompt))
+        Assert.Contains($"Location {location} does not belong to a specific group", console.Command("setlocationname " & location, Prompt))
         Return console
     End Function
 
@@ -69,7 +69,7 @@ Public Class BeldavelTests
             Assert.Matches("customalert.default +Assistance Required +Yes +tell \[0\]", types)
             Assert.DoesNotContain("RECENT EMERGENCIES", types)
             Assert.Contains("No emergencies :-)", console.Command("list emergencies", Prompt))
-            Assert.Matches("1 +Reception +\S+ +\S+ +00:00:0", console.Command("list colleagues", Prompt))
+            Assert.Matches("1 +Reception +-1 +Ungrouped Locations +00:00:0", console.Command("list colleagues", Prompt))
             Dim all = console.Command("list", Prompt)
             For Each heading In {"RAISABLE ALERT TYPES", "RECENT EMERGENCIES", "COLLEAGUES"}
                 Assert.Contains(heading, all)

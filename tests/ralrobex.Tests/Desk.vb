@@ -6,8 +6,8 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' One station for a test: folders of its own, a site with a ward whose alerts go to the ward only
-''' and a lodge that may raise nothing, its Hub (talnelix) and colleagues (beldavel), and MainForm
+''' One station for a test: folders of its own, the service's site.xml with a ward whose alerts go to
+''' the ward only and a lodge that may raise nothing, its Hub (talnelix) and colleagues (beldavel), and MainForm
 ''' built and shown in this process as the program does. Mono reads TMPDIR once per process, so the
 ''' pipes are in this process's temp folder and the Hub and beldavel are started with it.
 ''' </summary>
@@ -15,7 +15,6 @@ Public Class Desk
     Implements IDisposable
 
     Private Const SiteXml As String =
-        "<site_settings><custom_alert_list><custom_alert><key>customalert.default</key><display_name>Assistance Required</display_name><hint>Assistance required!</hint><image_resource_name></image_resource_name></custom_alert></custom_alert_list>" &
         "<escalation_path_list><escalation_path><id>ward</id><escalation_level_list><escalation_level><target_group_id_list><target_group_id>1</target_group_id></target_group_id_list></escalation_level></escalation_level_list></escalation_path></escalation_path_list>" &
         "<group_list><group><id>1</id><name>Ward</name><when_list><when><key_list><key>customalert.default</key></key_list><use_escalation_path_id>ward</use_escalation_path_id></when></when_list></group>" &
         "<group><id>3</id><name>Lodge</name><when_list /></group></group_list>" &
@@ -44,9 +43,11 @@ Public Class Desk
         Dim data = Path.Combine(Root, "data", "Obrenix-Amps", "EVTERA3")
         Directory.CreateDirectory(Path.Combine(data, "Logs"))
         Dim port = New Random().Next(20000, 60000)
-        File.WriteAllText(Path.Combine(data, "site.xml"), SiteXml.Replace("<site_settings>", $"<site_settings><udp_port>{port}</udp_port><tcp_port>{port}</tcp_port>"))
+        File.WriteAllText(Path.Combine(data, "site.xml"), File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "site.xml")).
+            Replace("<site_settings>", $"<site_settings><udp_port>{port}</udp_port><tcp_port>{port}</tcp_port>").Replace("</site_settings>", SiteXml))
         File.WriteAllText(Path.Combine(data, "global.xml"), "<global_settings><download_licence_from>" &
-            New Uri(Path.Combine(AppContext.BaseDirectory, "refusal.txt")).AbsoluteUri & "</download_licence_from></global_settings>")
+            New Uri(Path.Combine(AppContext.BaseDirectory, "refusal.txt")).AbsoluteUri & "</download_licence_from><download_site_configuration_from>" &
+            New Uri(Path.Combine(Root, "sites")).AbsoluteUri & "/{siteid}/site.xml</download_site_configuration_from></global_settings>")
         Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Root, "data"))
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"))
         site_settings.ForceRefresh()

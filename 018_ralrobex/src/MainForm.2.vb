@@ -624,6 +624,12 @@ Partial Public Class MainForm
             _myTraceSource.TraceEvent(TraceEventType.Information, 0, "Notification {0}: {1}", msg.Key, msg.Body)
             DisplayNotificationsAtStartupTimer.Tag = msg
             SysTrayIcon.ShowBalloonTip(siteSettings.PeriodToDisplayBalloonTips, msg.Caption, msg.Body, msg.Icon)
+            ' Mono raises no BalloonTipClosed when a tip times out: there it counts as closed then.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then
+                DisplayNotificationsAtStartupTimer.Tag = Nothing
+                DisplayNotificationsAtStartupTimer.Interval = siteSettings.PeriodToDisplayBalloonTips + 10000
+                DisplayNotificationsAtStartupTimer.Enabled = True
+            End If
             Exit Do
         Loop
     End Sub

@@ -31,10 +31,11 @@ Public Class MainFormTests
             Assert.Equal("customalert.default", DirectCast(button.CustomAlert, custom_alert).Key)
             Assert.Equal("Reception", Friendly(Of LocationController)(form, "_locationController").LocationName)
 
-            ' The licence notice is the first balloon.
+            ' The licence notice is the first balloon; the timer waits for it to go before the next.
+            Assert.Contains(Queued(form).Single, {NotificationMessage.Keys.NoLicence, NotificationMessage.Keys.NoLicenceAskAdministrator})
             Friendly(Of Object)(form, "DisplayNotificationsAtStartupTimer_Tick", form, EventArgs.Empty)
-            Dim shown = Friendly(Of Timer)(form, "DisplayNotificationsAtStartupTimer").Tag
-            Assert.Contains(DirectCast(shown, NotificationMessage).Key, {NotificationMessage.Keys.NoLicence, NotificationMessage.Keys.NoLicenceAskAdministrator})
+            Assert.Empty(Queued(form))
+            Assert.True(Friendly(Of Timer)(form, "DisplayNotificationsAtStartupTimer").Enabled)
 
             ' Colleagues elsewhere make the button's heart count.
             desk.Colleague("Office")

@@ -167,10 +167,18 @@ Partial Public Class MainForm
             Environment.SetEnvironmentVariable(RESTARTED_VARIABLE, Nothing)
             QueueNotification(NotificationMessage.RestartedBecauseSiteFileChanged())
         End If
-        If theSiteSettings.LocationSense.Sensors.Count > 0 Then
-            _locationSensor = New SensorArray With {.BurdenOfProofThreshold = CInt(theSiteSettings.LocationSense.BurdenOfProof)}
-            _locationSensor.Start(SensorFactory.FromConfiguration(theSiteSettings.LocationSense.Sensors))
-        End If
+        StartLocationSensing()
+    End Sub
+
+    ''' <summary>
+    ''' The site's location_sense sensors gather evidence that the computer has moved; at the
+    ''' burden of proof the location is suggested (_locationSensor_BurdenOfProofReached).
+    ''' </summary>
+    Private Sub StartLocationSensing()
+        Dim theSense = evtera.lib.Configuration.site_settings.Fetch.LocationSense
+        If theSense.Sensors.Count = 0 Then Return
+        _locationSensor = New SensorArray With {.BurdenOfProofThreshold = CInt(theSense.BurdenOfProof)}
+        _locationSensor.Start(SensorFactory.FromConfiguration(theSense.Sensors))
     End Sub
 
     ''' <summary>

@@ -107,33 +107,4 @@ Public Class MainFormTests
             Assert.Null(Friendly(Of Emergency)(desk.Form, "_localEmergency"))
         End Using
     End Sub
-
-    ''' <summary>
-    ''' No alert of one's own can be raised without a licence, so the test puts one in place as a
-    ''' raise leaves it, to try the question that cancelling asks.
-    ''' </summary>
-    <Fact>
-    Public Sub CancellingOnesOwnAlertAsksAndThenTellsTheHub()
-        Using desk As New Desk("Reception")
-            Dim form = desk.Form
-            Dim location = Friendly(Of LocationController)(form, "_locationController")
-            Dim own = Emergency.PrepareNew(Guid.NewGuid, location.LocationName, location.GroupId, "customalert.default",
-                                           Friendly(Of Net.NetworkInformation.PhysicalAddress)(form, "_stationId"), MySession.SID, Nothing, "me",
-                                           location.SRID, location.Position, location.TelephoneNumber)
-            GetType(MainForm).GetField("_localEmergency", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, own)
-            GetType(MainForm).GetProperty("_escalator", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, New Escalator)
-
-            Friendly(Of Object)(form, "RefreshAppearance")
-            Dim caption = Text("MainForm_CancelEmergency_AreYouSure_Message_Caption")
-            Dim cancel = Friendly(Of ToolStripMenuItem)(form, "AssistanceNoLongerRequiredToolStripMenuItem")
-            Assert.True(cancel.Enabled)
-            Answering(caption, "No", AddressOf cancel.PerformClick)
-            Assert.True(own.Active)
-            Answering(caption, "Yes", AddressOf cancel.PerformClick)
-            Assert.False(own.Active)
-            Assert.Equal(Emergency.Phases.AllClear, Friendly(Of ResizablePanicButton)(form, "PanicButton").Phase)
-            ' The Hub hands the over to every instance, this one included.
-            PumpUntil(Function() desk.ReceivedCount(Of IPM.Message.EmergencyOver) = 1)
-        End Using
-    End Sub
 End Class

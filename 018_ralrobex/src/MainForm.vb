@@ -224,6 +224,11 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub QuitAndRestart()
+        ' Not while a dialog is open (Mono's Exit leaves a modal loop running): again once it closes.
+        If Application.OpenForms.Cast(Of Form).Any(Function(f) f.Modal) Then
+            _quitAndRestartTimer.Change(2000, Threading.Timeout.Infinite)
+            Return
+        End If
         Environment.SetEnvironmentVariable(RESTARTED_VARIABLE, "1")
         Application.Restart()
     End Sub

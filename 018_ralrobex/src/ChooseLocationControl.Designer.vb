@@ -49,11 +49,13 @@ Partial Class ChooseLocationControl
         Me.NewLocationButton.Size = New System.Drawing.Size(90, 23)
         Me.NewLocationButton.TabIndex = 3
         Me.NewLocationButton.Text = "&New..."
+        Me.NewLocationButton.AutoSize = True
         Me.RenameLocationButton.Location = New System.Drawing.Point(312, 79)
         Me.RenameLocationButton.Name = "RenameLocationButton"
         Me.RenameLocationButton.Size = New System.Drawing.Size(90, 23)
         Me.RenameLocationButton.TabIndex = 4
         Me.RenameLocationButton.Text = "&Rename..."
+        Me.RenameLocationButton.AutoSize = True
         Me.TelephoneLabel.AutoSize = True
         Me.TelephoneLabel.Location = New System.Drawing.Point(3, 183)
         Me.TelephoneLabel.Name = "TelephoneLabel"

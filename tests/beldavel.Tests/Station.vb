@@ -20,7 +20,7 @@ Public Class Station
         End Get
     End Property
 
-    Public ReadOnly Property Pipes As String
+    Public Overridable ReadOnly Property Pipes As String
         Get
             Return Path.Combine(Root, "tmp")
         End Get

@@ -6,12 +6,13 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' One station for a test: folders of its own, the service's site.xml with a ward whose alerts go to
+''' One station for a test (beldavel.Tests/Station.vb) whose site.xml has a ward whose alerts go to
 ''' the ward only and a lodge that may raise nothing, its Hub (talnelix) and colleagues (beldavel), and MainForm
 ''' built and shown in this process as the program does. Mono reads TMPDIR once per process, so the
 ''' pipes are in this process's temp folder and the Hub and beldavel are started with it.
 ''' </summary>
 Public Class Desk
+    Inherits Station
     Implements IDisposable
 
     Private Const SiteXml As String =
@@ -20,7 +21,6 @@ Public Class Desk
         "<group><id>3</id><name>Lodge</name><when_list /></group></group_list>" &
         "<location_list><location><name>Ward 1</name><group_id>1</group_id></location><location><name>Lodge</name><group_id>3</group_id></location></location_list></site_settings>"
 
-    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath, "ralrobex.Tests." & Guid.NewGuid.ToString("N"))
     Public ReadOnly Hub As Running
     Public ReadOnly Form As MainForm
     ''' <summary>Every alert message the Hub hands this instance, as the form's IPM server gets it.</summary>
@@ -28,6 +28,12 @@ Public Class Desk
     Private ReadOnly _consoles As New List(Of Running)
     ''' <summary>Held while the Hub's pipe in the shared temp folder is this test's.</summary>
     Private ReadOnly _pipeLock As FileStream
+
+    Public Overrides ReadOnly Property Pipes As String
+        Get
+            Return Path.GetTempPath
+        End Get
+    End Property
 
     Public Sub New(location As String)
         _pipeLock = New FileStream(Path.Combine(Path.GetTempPath, "ralrobex.Tests.lock"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
@@ -40,14 +46,8 @@ Public Class Desk
                 Threading.Thread.Sleep(500)
             End Try
         Loop
-        Dim data = Path.Combine(Root, "data", "Obrenix-Amps", "EVTERA3")
-        Directory.CreateDirectory(Path.Combine(data, "Logs"))
-        Dim port = New Random().Next(20000, 60000)
-        File.WriteAllText(Path.Combine(data, "site.xml"), File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "site.xml")).
-            Replace("<site_settings>", $"<site_settings><udp_port>{port}</udp_port><tcp_port>{port}</tcp_port>").Replace("</site_settings>", SiteXml))
-        File.WriteAllText(Path.Combine(data, "global.xml"), "<global_settings><download_licence_from>" &
-            New Uri(Path.Combine(AppContext.BaseDirectory, "refusal.txt")).AbsoluteUri & "</download_licence_from><download_site_configuration_from>" &
-            New Uri(Path.Combine(Root, "sites")).AbsoluteUri & "/{siteid}/site.xml</download_site_configuration_from></global_settings>")
+        Dim site = Path.Combine(Data, "site.xml")
+        File.WriteAllText(site, File.ReadAllText(site).Replace("</site_settings>", SiteXml))
         Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Root, "data"))
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"))
         site_settings.ForceRefresh()
@@ -83,17 +83,6 @@ Public Class Desk
         console.WaitFor("beldavel> ")
         console.Command("setlocationname " & location, "beldavel> ")
         Return console
-    End Function
-
-    Private Function Start(program As String) As Running
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppContext.BaseDirectory, program) & """") With {
-            .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True, .RedirectStandardError = True,
-            .WorkingDirectory = AppContext.BaseDirectory}
-        psi.EnvironmentVariables("XDG_DATA_HOME") = Path.Combine(Root, "data")
-        psi.EnvironmentVariables("XDG_CONFIG_HOME") = Path.Combine(Root, "config")
-        psi.EnvironmentVariables("TMPDIR") = Path.GetTempPath
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Return New Running(Process.Start(psi))
     End Function
 
     Public Function ReceivedCount(Of T)() As Integer
@@ -152,7 +141,7 @@ Public Class Desk
                               New Resources.ResourceManager("ralrobex.localisable", GetType(MainForm).Assembly)).GetString(key)
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Shadows Sub Dispose() Implements IDisposable.Dispose
         If Not Form.IsDisposed Then
             Answering(Text("MainForm_FormClosing_AreYouSure_Message_Caption"), "Yes", AddressOf Form.Close)
         End If
@@ -164,9 +153,6 @@ Public Class Desk
         Next
         Hub.Dispose()
         _pipeLock.Dispose()
-        Try
-            Directory.Delete(Root, True)
-        Catch ex As IOException
-        End Try
+        MyBase.Dispose()
     End Sub
 End Class

@@ -237,7 +237,7 @@ Partial Public Class MainForm
         ' Caller to show the user an error as to why their live panic mode was cancelled.
         Dim newDefault = _alerts.GetItemOrAGoodDefault(previouslySelectedAlertKey)
 
-        ' The replacement is announced only while the button is in panic mode; otherwise the
+        ' The replacement is announced only while the button is Good; otherwise the
         ' switch below happens without a notification.
         If Me.PanicButton.OperationalStatus = ResizablePanicButton.OperationalStates.Good Then
             ' Need to tell the user why we just changed their alert type on the fly

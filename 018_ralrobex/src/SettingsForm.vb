@@ -176,16 +176,16 @@ Public Class SettingsForm
         locationHistoryTable.Populate(MySession.HostName, evtera.lib.Configuration.site_settings.Fetch, evtera.lib.Configuration.station_settings.Fetch)
         ChooseLocationControl1.History = locationHistoryTable
         ChooseLocationControl1.LocationName = _locationName
-        ' The checkbox is ticked only for Portability None. PersistControls maps ticked back to
-        ' None and unticked to Local, so any other mode is saved as Local.
+        ' The checkbox is ticked only for Portability Fixed. PersistControls maps ticked back to
+        ' Fixed and unticked to Movable, so any other mode is saved as Movable.
         ChooseLocationControl1.DontAskAgain = (_host.Portability = evtera.lib.Misc.PortabilityModes.Fixed)
         If _mayAmendAnySetting Then
-            ' Administrators always get Read and Write here, whatever the host grants users.
+            ' Administrators always get SelectFromList and ModifyList here, whatever the host grants users.
             ChooseLocationControl1.Permissions = evtera.lib.Misc.LocationNamePermissions.SelectFromList + evtera.lib.Misc.LocationNamePermissions.ModifyList
             ClearLocationHistoryButton.Enabled = True
         Else
             ChooseLocationControl1.Permissions = _host.LocationNameUserPermissions
-            ' Non-administrators may clear history only if the host grants the Write bit.
+            ' Non-administrators may clear history only if the host grants the ModifyList bit.
             ClearLocationHistoryButton.Enabled = (_host.LocationNameUserPermissions And evtera.lib.Misc.LocationNamePermissions.ModifyList) > 0
         End If
 
@@ -198,8 +198,8 @@ Public Class SettingsForm
             AllowContextMenuField.Checked = .AllowContextMenu
         End With
 
-        ' The first true case wins. None gives index 0, exactly Read gives 1, and any value with
-        ' the Write bit gives 2. A value matching none of these leaves the index at -1, and
+        ' The first true case wins. None gives index 0, exactly SelectFromList gives 1, and any value
+        ' with the ModifyList bit gives 2. A value matching none of these leaves the index at -1, and
         ' PersistControls then keeps the host's value unchanged. The index order must match the
         ' three items in UserPermissionsField.
         Select Case True

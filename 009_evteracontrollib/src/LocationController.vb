@@ -317,13 +317,13 @@ Public Class LocationController
     Else
       _host = competingSettings
 
-      ' The most recent location is restored before the Static check, which also needs a non-empty
+      ' The most recent location is restored before the Fixed check, which also needs a non-empty
       ' location name to set SafelyAssumed.
       If String.IsNullOrEmpty(competingSettings.MostRecentLocationName) = False Then
         ChangeLocation(competingSettings.MostRecentLocationName)
       End If
 
-      ' Assume that if Portability Mode is set to "Static" of if the user gave us a -d* parameter
+      ' Assume that if Portability Mode is set to "Fixed" of if the user gave us a -d* parameter
       ' then we can safely assume that this is the user's computer.
       If (_host.Portability = evtera.[lib].Misc.PortabilityModes.Fixed) AndAlso (String.IsNullOrEmpty(_locationName) = False) Then
         _safelyAssumed = True

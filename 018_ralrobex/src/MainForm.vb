@@ -359,7 +359,7 @@ Partial Public Class MainForm
     ''' <summary>
     ''' Mono cannot shell-execute an address; there the desktop's opener (xdg-open) takes it.
     ''' </summary>
-    Private Shared Sub OpenInBrowser(address As String)
+    Friend Shared Sub OpenInBrowser(address As String)
         If Environment.OSVersion.Platform = PlatformID.Unix Then
             Process.Start("xdg-open", address)
         Else

@@ -336,7 +336,7 @@ Public Class SelectLicenceForm
 
     Private Sub LinkLabel1_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
         Dim gs = evtera.lib.Configuration.global_settings.Fetch
-        System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo(gs.MyEVTERADotCom.AbsoluteUri) With {.UseShellExecute = True})
+        MainForm.OpenInBrowser(gs.MyEVTERADotCom.AbsoluteUri)
     End Sub
 
     Private Sub RefreshButton_Click(sender As Object, e As EventArgs) Handles RefreshButton.Click
@@ -360,7 +360,7 @@ Public Class SelectLicenceForm
         Else
             returnUrl = My.Resources.localisable.RegisterForTrialURL
         End If
-        System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo(returnUrl) With {.UseShellExecute = True})
+        MainForm.OpenInBrowser(returnUrl)
     End Sub
 
 #End Region

@@ -21,7 +21,7 @@ Public Class SwitchTests
         pressed.DynamicInvoke(sw, EventArgs.Empty)
     End Sub
 
-    ''' <summary>H7: the station's Big Green Button (shadowing the console) on a PacDrive board.</summary>
+    ''' <summary>H7: the station's Big Green Button (shadowing the console) on a PacDrive board, at Reception in the Ward group.</summary>
     <Fact>
     Public Sub H7_APressRaisesAnAlertAndTheAppearanceFollowsIt()
         Dim station = station_settings.Fetch
@@ -29,10 +29,15 @@ Public Class SwitchTests
         station.HostUpdated(New host With {.Name = My.Computer.Name})
         station.Hosts(My.Computer.Name).RecordUseOfLocationName("Reception")
         station.Persist()
+        Dim site = site_settings.Fetch
+        site.customAlertsList.Add(custom_alert.DEFAULT_KEY, New custom_alert With {.Key = custom_alert.DEFAULT_KEY, .DisplayName = "Assistance"})
+        site.Groups.Add(1, New group With {.Id = 1, .Name = "Ward"})
+        site.Locations.Add("Reception", New location With {.Name = "Reception", .GroupId = 1})
+        site.Persist()
         PacDrive.AttachedBoards = 1
         StartHub()
         Dim colleague = Client(Pid)
-        Register(Pid, Carol, "carol")
+        Dim inGroup = Register(Pid, Carol, "carol").GroupId
 
         Dim controller As New HardwareSwitchController
         controller.Start()
@@ -47,6 +52,8 @@ Public Class SwitchTests
             Assert.True(Threading.SpinWait.SpinUntil(Function() colleague.OfType(Of RaiseEmergency).Any, 10000))
             Dim raised = colleague.OfType(Of RaiseEmergency).Single
             Assert.Equal({"Reception", "customalert.default"}, {raised.AtLocationName, raised.CategoryName})
+            Assert.Equal({1}, raised.TargetGroups)
+            Assert.True(Emergency.FromIPM(raised).AimedAtGroup(inGroup))
             Assert.True(Threading.SpinWait.SpinUntil(Function() sw.Appearance = Misc.HardwareSwitchAppearances.AssistanceRequested, 10000))
 
             Assert.True(Assert.IsType(Of Ack)(Service.Send(Attend(raised, Pid, Carol))).IsOk)

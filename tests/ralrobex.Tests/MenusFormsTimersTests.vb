@@ -164,11 +164,16 @@ Public Class MenusFormsTimersTests
                                                      Friendly(Of TextBox)(wizard, "ActivationCodeFld").Text = "123456"
                                                      boxes = AnswerBoxes(Sub() Friendly(Of Button)(wizard, "NextButton").PerformClick())
                                                      Assert.False(Friendly(Of Button)(wizard, "PreviousButton").Enabled)
+                                                     Friendly(Of Object)(wizard, "LinkLabel1_LinkClicked", wizard, Nothing)
+                                                     Friendly(Of Object)(wizard, "FreeTrialLabel_LinkClicked", wizard, Nothing)
                                                      Friendly(Of Button)(wizard, "CancelButton").PerformClick()
                                                  End Sub, Sub() Click(form, item))
                 Assert.Contains("refused site 123456", Assert.Single(boxes))
             Next
             Assert.False(Licence.Fetch.Exists)
+            ' the wizard's links, opened twice, go to the browser
+            Desk.PumpUntil(Function() Started.Length = 4)
+            Assert.Equal({global_settings.Fetch.MyEVTERADotCom.AbsoluteUri, global_settings.Fetch.MyEVTERADotCom.AbsoluteUri, Text("RegisterForTrialURL"), Text("RegisterForTrialURL")}.Select(Function(a) "xdg-open " & a), Started.OrderBy(Function(l) l))
 
             boxes = AnswerBoxes(Sub() Click(form, "RefreshLicenceToolStripMenuItem"))
             Assert.Equal(Text("MainForm_LicenceUnchanged_Message_Caption") & ": " & Text("MainForm_LicenceUnchanged_Message_Text"), Assert.Single(boxes))

@@ -31,9 +31,12 @@ Public Class TalnelixTests
             Assert.NotEqual(before, DeviceId(talnelix.Command("LIST STATUS")))
             Assert.Contains("Unrecognised option!", talnelix.Command("REGEN"))
 
-            Assert.DoesNotContain("Exception", talnelix.Command("REFRESH"))
-            Assert.DoesNotContain("Exception", talnelix.Command("REFRESH SITE"))
-            Assert.DoesNotContain("Exception", talnelix.Command("REFRESH LICENCE"))
+            ' no site file at the site server's address yet; the licence server's stand-in refuses
+            Dim missingSite = "No site configuration file at " & New Uri(Path.Combine(station.Root, "sites")).AbsoluteUri
+            Dim refreshed = talnelix.Command("REFRESH")
+            Assert.True(refreshed.Contains(missingSite) AndAlso refreshed.Contains("The licence server refused"), refreshed)
+            Assert.Contains(missingSite, talnelix.Command("REFRESH SITE"))
+            Assert.Contains("The licence server refused", talnelix.Command("REFRESH LICENCE"))
 
             Assert.Contains("Current trace level: Information", talnelix.Command("TRACE"))
             Assert.Contains("Current trace level: Verbose", talnelix.Command("trace verbose"))
@@ -52,7 +55,7 @@ Public Class TalnelixTests
     End Sub
 
     <Fact>
-    Public Sub OneCommandOnTheCommandLineRunsAndEnds()
+    Public Sub OneCommandOnTheCommandLineRunsAndEndsAsTheEndOfInputDoes()
         Using station As New Station
             Dim output = station.Run("talnelix.exe", "HELP")
             Assert.Contains("REFRESH SITE|LICENCE|*", output)
@@ -60,6 +63,8 @@ Public Class TalnelixTests
             output = station.Run("talnelix.exe", "LIST", "STATUS")
             Assert.Contains("Not started yet", output)
             Assert.DoesNotContain("Exception", output)
+            ' the end of its input (Ctrl-D) ends the prompt as QUIT does
+            Assert.DoesNotContain("Exception", station.Run("talnelix.exe"))
         End Using
     End Sub
 End Class

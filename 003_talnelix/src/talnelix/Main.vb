@@ -305,7 +305,9 @@ Namespace talnelix
             ShowLine("QUIT or EXIT to finish.  HELP or ? for information")
             Do
                 Show("belvotia> ")
-                Dim s As String = Console.ReadLine.Trim
+                ' The end of input (Ctrl-D, or commands piped in) ends the loop like QUIT.
+                Dim s As String = Console.ReadLine()?.Trim
+                If s Is Nothing Then Exit Do
 
                 If String.IsNullOrEmpty(s) Then
                     Continue Do

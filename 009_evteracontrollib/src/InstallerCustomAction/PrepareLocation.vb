@@ -184,7 +184,7 @@ Public Class PrepareLocation
           myTrace.TraceInformation("Unable to parse {0} property.  Must be either {1} or {2}", PropertyName.DoPrompt, Boolean.TrueString, Boolean.FalseString)
 
         Else
-          ' True maps to Portable and False to Static; IIf returns Object, hence the CType.
+          ' True maps to Movable and False to Fixed; IIf returns Object, hence the CType.
           SetHostPortability(My.Computer.Name, CType(IIf(b, evtera.[lib].Misc.PortabilityModes.Movable, evtera.[lib].Misc.PortabilityModes.Fixed), evtera.[lib].Misc.PortabilityModes))
 
         End If

@@ -2,20 +2,22 @@ Imports System.Security.Principal
 Imports evtera.lib
 Imports evtera.lib.Configuration
 Imports evtera.lib.IPM
-Imports Microsoft.SqlServer.Types
+Imports evtera.control.lib
 Imports IPMMessage = evtera.lib.IPM.Message
 
 Namespace Hardware
 ''' <summary>
 ''' Binds the enabled switches of station.xml and registers each with the Hub as an instance of its
-''' own (a SID per switch, this process's id). A press raises an alert through the Hub; the Hub's
-''' echoes of that alert, sent to this process's instance pipe, set the switch's Appearance.
+''' own (a SID per switch, this process's id). A press raises an alert through the Hub, escalated as the
+''' console client escalates its own; the Hub's echoes of that alert, sent to this process's instance
+''' pipe, set the switch's Appearance, and an attend or all clear stops its escalator.
 ''' </summary>
 Public Class HardwareSwitchController
     Private _myTraceSource As New TraceSource(Me.GetType.Namespace)
     Private ReadOnly _sids As New Dictionary(Of IHardwareSwitch, SecurityIdentifier)
     ''' <summary>The alerts raised by the switches, by alert id.</summary>
     Private ReadOnly _alerts As New Dictionary(Of Guid, IHardwareSwitch)
+    Private ReadOnly _escalators As New Dictionary(Of Guid, Escalator)
     Private _server As IPMServer
 
     Public ReadOnly Property Switches As New List(Of IHardwareSwitch)
@@ -72,6 +74,9 @@ Public Class HardwareSwitchController
             bound = New List(Of IHardwareSwitch)(Switches)
             Switches.Clear()
             _alerts.Clear()
+            For Each es In _escalators.Values.ToList
+                es.Dispose()
+            Next
         End SyncLock
         For Each sw In bound
             RemoveHandler sw.SwitchPressed, AddressOf OnSwitchPressed
@@ -99,17 +104,40 @@ Public Class HardwareSwitchController
     Private Sub OnSwitchPressed(sender As Object, e As EventArgs)
         Dim sw = CType(sender, IHardwareSwitch)
         Try
-            Dim id As Guid = Guid.NewGuid
-            Dim msg = IPMMessage.RaiseEmergency.Prepare(id, sw.CustomAlertKey, station_settings.Fetch.DeviceId, _sids(sw), sw.LocationName, Nothing,
-                SpatialReferenceId.Null, SqlGeography.Null, Nothing, evtera.lib.Misc.Platforms.Windows, Hub.GroupOf(sw.LocationName), New AssistanceGroupIdList, False)
+            Dim key As String = If(String.IsNullOrEmpty(sw.CustomAlertKey), custom_alert.DEFAULT_KEY, sw.CustomAlertKey)
+            Dim location As New LocationController(False, My.Computer.Name, sw.LocationName)
+            If Not location.CustomAlertsICanRaise.ContainsKey(key) Then
+                _myTraceSource.TraceEvent(TraceEventType.Warning, 0, "HardwareSwitchController: {0} pressed: {1} cannot be raised by location {2} in group {3}", sw.Id, key, location.LocationName, location.GroupId)
+                Return
+            End If
+            Dim alert As custom_alert = location.CustomAlertsICanRaise(key)
+            Dim emergency = evtera.lib.Emergency.PrepareNew(Guid.NewGuid, location.LocationName, location.GroupId, key, station_settings.Fetch.DeviceId, _sids(sw), Nothing,
+                Nothing, location.SRID, location.Position, location.TelephoneNumber)
+            Dim levels = location.EscalationLevelsFor(alert)
+            Dim escalator As New Escalator
+            AddHandler escalator.OnSend, AddressOf Escalator_OnSend
+            AddHandler escalator.OnFinished, AddressOf Escalator_OnFinished
             SyncLock _alerts
-                _alerts(id) = sw
+                _alerts(emergency.ID) = sw
+                _escalators(emergency.ID) = escalator
             End SyncLock
-            Dim reply = New IPMClient(IPMHelper.IPM_PIPENAME_INTO_SERVICE).Send(msg)
-            _myTraceSource.TraceEvent(TraceEventType.Information, 0, "HardwareSwitchController: {0} pressed, alert {1}: {2}", sw.Id, id, reply)
+            escalator.Trigger(emergency, levels, alert.SecsBeforeRepeating)
+            _myTraceSource.TraceEvent(TraceEventType.Information, 0, "HardwareSwitchController: {0} pressed, alert {1}", sw.Id, emergency.ID)
         Catch ex As Exception
             _myTraceSource.TraceEvent(TraceEventType.Error, 0, "HardwareSwitchController: {0} pressed: {1}", sw.Id, ex)
         End Try
+    End Sub
+
+    Private Sub Escalator_OnSend(sender As Object, e As EscalatorSendEventArgs)
+        Dim reply = New IPMClient(IPMHelper.IPM_PIPENAME_INTO_SERVICE).Send(IPMMessage.RaiseEmergency.Prepare(e.Emergency))
+        _myTraceSource.TraceEvent(TraceEventType.Information, 0, "HardwareSwitchController: alert {0} sent to group(s) {1}: {2}", e.Emergency.ID, e.Emergency.TargetGroups, reply)
+    End Sub
+
+    Private Sub Escalator_OnFinished(sender As Object, e As EscalatorFinishedEventArgs)
+        SyncLock _alerts
+            _escalators.Remove(e.Emergency.ID)
+        End SyncLock
+        CType(sender, Escalator).Dispose()
     End Sub
 
     ''' <summary>The Hub's echo of an alert, attend or all clear.</summary>
@@ -117,6 +145,7 @@ Public Class HardwareSwitchController
         Dim id As Guid = CObj(e.MsgIn).ID
         SyncLock _alerts
             Dim sw As IHardwareSwitch = Nothing
+            If _escalators.ContainsKey(id) Then _escalators(id).ResponseReceived(e.MsgIn)
             If _alerts.TryGetValue(id, sw) Then
                 Select Case True
                     Case TypeOf e.MsgIn Is IPMMessage.RaiseEmergency

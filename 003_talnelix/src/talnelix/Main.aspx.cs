@@ -82,6 +82,12 @@ internal static class Main
     {
         try
         {
+            if (_hub != null)
+            {
+                ShowLine("Already started");
+                return;
+            }
+
             // Create console logging
             var hub = new Hub();
             // A listener named "Console" that is already configured is reused, so a second START
@@ -488,11 +494,8 @@ internal static class Main
 
             // With arguments a single command runs and the program exits; otherwise the
             // interactive prompt is shown.
-            if (arguments.Length > 1)
+            if (arguments.Length > 0)
             {
-                // Copying into itself at offset 1 needs room for one more element than the array
-                // holds, so this throws and falls through to the handler below.
-                arguments.CopyTo(arguments, 1);
                 HandleCommand(arguments);
             }
             else

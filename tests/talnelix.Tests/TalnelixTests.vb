@@ -18,6 +18,7 @@ Public Class TalnelixTests
             Assert.Contains("Cannot view/modify TRACE settings until started", talnelix.Command("TRACE"))
 
             Assert.Contains("Hub started", talnelix.Command("START"))
+            Assert.Contains("Already started", talnelix.Command("START"))
             Assert.True(File.Exists(pipe))
             Dim list = talnelix.Command("LIST")
             For Each heading In {"My Site:", "Master:", "Bridge:", "# Subnet", "Host Name", "Alert Type"}

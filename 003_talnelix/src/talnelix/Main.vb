@@ -213,6 +213,10 @@ Namespace talnelix
 
         Private Sub OnStart()
             Try
+                If _hub IsNot Nothing Then
+                    ShowLine("Already started")
+                    Return
+                End If
                 Dim H As New Hub
                 ' A listener named "Console" already on the source is reused rather than
                 ' duplicated; a new one is added only when none exists.

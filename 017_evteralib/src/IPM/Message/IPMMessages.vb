@@ -338,15 +338,15 @@ Namespace IPM.Message
         End Sub
 
         Public Overrides Function GetPayload() As String() Implements IInterProcessMessage.GetPayload
-            Dim psz As String
+            Dim stationIdString As String
             If _stationId Is Nothing Then
-                psz = String.Empty
+                stationIdString = String.Empty
             ElseIf _stationId.Equals(PhysicalAddress.None) Then
-                psz = "0"
+                stationIdString = "0"
             Else
-                psz = _stationId.ToString
+                stationIdString = _stationId.ToString
             End If
-            Return New String() {_message, _locationName, psz, _groupId}
+            Return New String() {_message, _locationName, stationIdString, _groupId}
         End Function
 
         Public Shared Function Prepare(ByVal message As String, ByVal locationName As String, stationId As PhysicalAddress, groupId As Integer) As AckInstanceStart

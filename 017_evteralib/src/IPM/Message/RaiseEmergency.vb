@@ -96,15 +96,15 @@ Public Class RaiseEmergency
     End Sub
 
     Public Overrides Function GetPayload() As String() Implements IInterProcessMessage.GetPayload
-        Dim StaStatId As String
+        Dim raisedAtStationIdString As String
         ' Three-way encoding that Create mirrors: Nothing becomes an empty string,
         ' PhysicalAddress.None becomes "0", and any other address becomes its ToString form.
         If _raisedAtStationId Is Nothing Then
-            StaStatId = String.Empty
+            raisedAtStationIdString = String.Empty
         ElseIf _raisedAtStationId.Equals(Net.NetworkInformation.PhysicalAddress.None) Then
-            StaStatId = "0"
+            raisedAtStationIdString = "0"
         Else
-            StaStatId = _raisedAtStationId.ToString()
+            raisedAtStationIdString = _raisedAtStationId.ToString()
         End If
         ' Element order must match the indices in Create. The legacy-button flag sits at index 8,
         ' ahead of the username, even though Prepare takes it last.
@@ -112,7 +112,7 @@ Public Class RaiseEmergency
             _processId.ToString(),
             _ID.ToString(),
             _categoryName,
-            StaStatId,
+            raisedAtStationIdString,
             If(_raisedBySessionId Is Nothing, Nothing, _raisedBySessionId.ToString()),
             _AtLocationName,
             CStr(_InGroupId),

@@ -129,8 +129,8 @@ Public Class UpgradeAgent
         If Not MD5Helper.AreEqual(_release.Hash, suspect.Hash) Then
             If traceSource.Switch.ShouldTrace(TraceEventType.Warning) Then
                 Dim expected As New HexString(_release.Hash)
-                Dim tinytext = New HexString(suspect.Hash)
-                traceSource.TraceEvent(TraceEventType.Warning, 0, "UpgradeAgent after download hashes do not match: found {0} expecting {1}", tinytext.ToString, expected.ToString)
+                Dim found = New HexString(suspect.Hash)
+                traceSource.TraceEvent(TraceEventType.Warning, 0, "UpgradeAgent after download hashes do not match: found {0} expecting {1}", found.ToString, expected.ToString)
             End If
             _status = States.unavailable
             Return False
@@ -143,8 +143,8 @@ Public Class UpgradeAgent
             Return False
         End If
         If traceSource.Switch.ShouldTrace(TraceEventType.Information) Then
-            Dim tinytext = New HexString(suspect.Hash)
-            traceSource.TraceEvent(TraceEventType.Information, 0, "UpgradeAgent downloaded {0}, version={1}, hash={2}", suspect.Filename, suspect.Version, tinytext.ToString)
+            Dim hash = New HexString(suspect.Hash)
+            traceSource.TraceEvent(TraceEventType.Information, 0, "UpgradeAgent downloaded {0}, version={1}, hash={2}", suspect.Filename, suspect.Version, hash.ToString)
         End If
         _store.Add(suspect.Version, suspect)
         _status = States.local
@@ -152,13 +152,13 @@ Public Class UpgradeAgent
     End Function
     Public Function TriggerInstall() As Boolean
         If Not _store.ContainsKey(_release.Version) Then Return False ' Not in local repo
-        Dim cmd = _store(_release.Version)
-        Dim mainstr As String = Configuration.site_settings.Fetch.UpgradeAgentMsiExecCommandLine
-        mainstr = Regex.Replace(mainstr, "\{msifilename\}", cmd.Filename, RegexOptions.IgnoreCase)
-        mainstr = System.Environment.ExpandEnvironmentVariables(mainstr)
+        Dim item = _store(_release.Version)
+        Dim arguments As String = Configuration.site_settings.Fetch.UpgradeAgentMsiExecCommandLine
+        arguments = Regex.Replace(arguments, "\{msifilename\}", item.Filename, RegexOptions.IgnoreCase)
+        arguments = System.Environment.ExpandEnvironmentVariables(arguments)
         Try
-            traceSource.TraceEvent(TraceEventType.Information, 0, "UpgradeAgent TriggerInstall {0} {1}", "msiexec.exe", mainstr)
-            Dim infoMsiexec As ProcessStartInfo = New ProcessStartInfo("msiexec.exe", mainstr)
+            traceSource.TraceEvent(TraceEventType.Information, 0, "UpgradeAgent TriggerInstall {0} {1}", "msiexec.exe", arguments)
+            Dim infoMsiexec As ProcessStartInfo = New ProcessStartInfo("msiexec.exe", arguments)
             If Environment.OSVersion.Version.Major >= 6 Then ' Windows Vista or higher
                 infoMsiexec.Verb = "runas" ' need privs.
                 infoMsiexec.UseShellExecute = True

@@ -1122,12 +1122,12 @@ Namespace Configuration
         If group.Whens Is Nothing Then
           Continue For
         End If
-        For Each nametime As [when] In group.Whens
-          If String.IsNullOrEmpty(nametime.UseEscalationPathId) Then
+        For Each eachWhen As [when] In group.Whens
+          If String.IsNullOrEmpty(eachWhen.UseEscalationPathId) Then
             Continue For
           End If
-          If Not EscalationPaths.ContainsKey(nametime.UseEscalationPathId) Then
-            Throw New SettingRelationshipException(Me, String.Format("group_list/group[id={0}]/when_list/when/use_escalation_path_id", group.Id), nametime.UseEscalationPathId, "escalation_path_list/escalation_path")
+          If Not EscalationPaths.ContainsKey(eachWhen.UseEscalationPathId) Then
+            Throw New SettingRelationshipException(Me, String.Format("group_list/group[id={0}]/when_list/when/use_escalation_path_id", group.Id), eachWhen.UseEscalationPathId, "escalation_path_list/escalation_path")
           End If
         Next
       Next
@@ -1166,23 +1166,23 @@ Namespace Configuration
 
       Put(nav, "days_before_licence_expiry_to_show_notification", CStr(_daysBeforeLicenceExpiryToShowNotification))
 
-      ' For an empty dictionary, Count - 1 is -1, and Dim entry5(-1) makes a zero-length array, so
+      ' For an empty dictionary, Count - 1 is -1, and Dim escalationPathArray(-1) makes a zero-length array, so
       ' PutList receives an empty array rather than Nothing. Entries are written in the
       ' dictionary's enumeration order.
-      Dim entry5(EscalationPaths.Count - 1) As escalation_path
-      EscalationPaths.Values.CopyTo(entry5, 0)
-      PutList(nav, GetType(escalation_path), entry5)
-      Dim entry2(Groups.Count - 1) As group
-      Groups.Values.CopyTo(entry2, 0)
-      PutList(nav, GetType(group), entry2)
+      Dim escalationPathArray(EscalationPaths.Count - 1) As escalation_path
+      EscalationPaths.Values.CopyTo(escalationPathArray, 0)
+      PutList(nav, GetType(escalation_path), escalationPathArray)
+      Dim groupArray(Groups.Count - 1) As group
+      Groups.Values.CopyTo(groupArray, 0)
+      PutList(nav, GetType(group), groupArray)
 
-      Dim entry2d(GroupCategoryPermissions.Count - 1) As group_category_permission
-      GroupCategoryPermissions.Values.CopyTo(entry2d, 0)
-      PutList(nav, GetType(group_category_permission), entry2d)
+      Dim permissionArray(GroupCategoryPermissions.Count - 1) As group_category_permission
+      GroupCategoryPermissions.Values.CopyTo(permissionArray, 0)
+      PutList(nav, GetType(group_category_permission), permissionArray)
 
-      Dim entry(_hosts.Count - 1) As host
-      _hosts.Values.CopyTo(entry, 0)
-      PutList(nav, GetType(host), entry)
+      Dim hostArray(_hosts.Count - 1) As host
+      _hosts.Values.CopyTo(hostArray, 0)
+      PutList(nav, GetType(host), hostArray)
       Put(nav, "ipm_connection_timeout_msecs", CStr(_IPMConnectionTimeoutMSecs))
 
       ' processing <latest_release>
@@ -1199,9 +1199,9 @@ Namespace Configuration
       End If
 
       ' processing <locations>
-      Dim entry1(Locations.Count - 1) As location
-      Locations.Values.CopyTo(entry1, 0)
-      PutList(nav, GetType(location), entry1)
+      Dim locationArray(Locations.Count - 1) As location
+      Locations.Values.CopyTo(locationArray, 0)
+      PutList(nav, GetType(location), locationArray)
 
       ' processing <location_sense>
       subnav = nav.SelectSingleNode("location_sense")

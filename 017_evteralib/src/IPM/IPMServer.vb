@@ -139,8 +139,8 @@ Namespace IPM
                                 ' Disconnecting after every request frees the pipe for the next
                                 ' client.
                                 pipeServer.Disconnect()
-                            Catch caf As Exception
-                                RaiseErrorEvent(caf)
+                            Catch ex As Exception
+                                RaiseErrorEvent(ex)
                             End Try
                         End Try
                     Loop Until bError

@@ -120,7 +120,7 @@ Public Class LogonSessionList
         ' Any 0 in filter returns every key. For example {0, 5} returns all entries, while {3, 5}
         ' returns only sessions in group 3 or 5. An empty filter returns an empty list, and a null
         ' filter throws.
-        If Array.IndexOf(filter, 0) <> -1 Then 'empty group matcher ==> return all
+        If Array.IndexOf(filter, Constants.ALL_GROUPS_GROUP_ID) <> -1 Then 'empty group matcher ==> return all
             Return New List(Of SecurityIdentifier)(Me.Keys)
         End If
         Dim l As New List(Of SecurityIdentifier)

@@ -475,7 +475,7 @@ Public Class MyNetwork
         Try
             Using socket As New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
                 ' UDP connect performs route lookup and source-address selection without sending traffic.
-                socket.Connect(probeTarget, 53)
+                socket.Connect(probeTarget, Constants.DNS_PORT)
                 Dim localEndpoint As IPEndPoint = TryCast(socket.LocalEndPoint, IPEndPoint)
                 If localEndpoint Is Nothing OrElse localEndpoint.Address Is Nothing Then Return False
                 If IPAddress.IsLoopback(localEndpoint.Address) OrElse localEndpoint.Address.IsLinkLocal Then Return False

@@ -78,7 +78,7 @@ Namespace Configuration
             Dim g As New group
             ' -1 marks ungrouped locations, and group_category_permission.Default sends that id to
             ' target group 0.
-            g.Id = -1
+            g.Id = Constants.EVERYONE_ELSE_GROUP_ID
             g.Name = "Ungrouped Locations"
             Return g
         End Function

@@ -81,8 +81,8 @@ Namespace Configuration
             el.SecsBeforeEscalating = 0
             ' Ungrouped (-1) targets group 0 rather than itself, and every other group targets its
             ' own id.
-            If forGroupId = -1 Then
-                el.TargetGroups.Add(0)
+            If forGroupId = Constants.EVERYONE_ELSE_GROUP_ID Then
+                el.TargetGroups.Add(Constants.ALL_GROUPS_GROUP_ID)
             Else
                 el.TargetGroups.Add(forGroupId)
             End If

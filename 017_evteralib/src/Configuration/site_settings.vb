@@ -56,7 +56,7 @@ Namespace Configuration
       Set (value As Integer)
         ' The default -1 lies outside 0..1000, so it is let through here. Without this, loading a
         ' file saved with the default would throw.
-        If (value = -1) Then
+        If (value = DEFAULT_ATTEMPTS_AT_SELF_CORRECTION_BEFORE_FULL_RESTART) Then
           ' okay ...
         Else
           ValidateBetween("attempts_at_self_correction_before_full_restart", value, MIN_ATTEMPTS_AT_SELF_CORRECTION_BEFORE_FULL_RESTART, MAX_ATTEMPTS_AT_SELF_CORRECTION_BEFORE_FULL_RESTART)
@@ -353,7 +353,7 @@ Namespace Configuration
       Set (value As Integer)
         ' -1 is also the default here and lies below MIN (45000). It is accepted alongside the
         ' range 45000..10800000.
-        If (value = -1) Then
+        If (value = DEFAULT_PERIOD_ALLOWED_TO_BE_ISOLATED_BEFORE_CORRECTION) Then
           ' okay ...
         Else
           ValidateBetween("period_allowed_to_be_isolated_before_correction", value, MIN_PERIOD_ALLOWED_TO_BE_ISOLATED_BEFORE_CORRECTION, MAX_PERIOD_ALLOWED_TO_BE_ISOLATED_BEFORE_CORRECTION)

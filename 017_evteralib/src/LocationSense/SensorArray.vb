@@ -17,7 +17,7 @@ Namespace LocationSense
         ''' </summary>
         Private _sensors As List(Of ISensor) = New List(Of ISensor)()
         Private _evidenceCount As Integer = 0
-        Private _burdenOfProofThreshold As Integer = 1000
+        Private _burdenOfProofThreshold As Integer = Configuration.location_sense.DEFAULT_BURDEN_OF_PROOF
         Private ReadOnly _myTraceSource As TraceSource = New TraceSource(Me.GetType.Namespace)
         Private _isStarted As Boolean = False
 

@@ -33,8 +33,7 @@ Public Class CustomAlertKeyList
         End If
         ' StringSplitOptions.None keeps empty entries and spaces, e.g. "a,,b" gives three
         ' keys, the middle one empty.
-        Dim parts = s.Split({","}, StringSplitOptions.None)
-        Return New CustomAlertKeyList(parts)
+        Return New CustomAlertKeyList(s.Split({","}, StringSplitOptions.None))
     End Function
 
 End Class

@@ -171,8 +171,7 @@ Public Class Joker
     ''' file exists.
     ''' </summary>
     Private Sub Load()
-        Dim b As String = ReadAllText(FullPath())
-        Dim r As Joker = FromString(b)
+        Dim r As Joker = FromString(ReadAllText(FullPath()))
         _whenPlayed = r.WhenPlayed
         _duration = r.Duration
     End Sub

@@ -94,8 +94,7 @@ Public Class LogonSessionList
     End Property
 
     Public Function Remove(key As SecurityIdentifier) As Boolean Implements IDictionary(Of SecurityIdentifier, LogonSession).Remove
-        Dim removed As Boolean = _dict.Remove(key)
-        Return removed
+        Return _dict.Remove(key)
     End Function
 
     Public Function TryGetValue(key As SecurityIdentifier, ByRef value As LogonSession) As Boolean Implements IDictionary(Of SecurityIdentifier, LogonSession).TryGetValue

@@ -56,8 +56,7 @@ Namespace Configuration
             Get
                 ' e.g. "Unexpected value (7) for group_id in …, refers to a group that doesn't
                 ' exist".
-                Dim m As String = String.Format("Unexpected value ({0}) for {1} in {2}, refers to a {3} that doesn't exist", _value, _settingName, _inFile, _refersToSettingName)
-                Return m
+                Return String.Format("Unexpected value ({0}) for {1} in {2}, refers to a {3} that doesn't exist", _value, _settingName, _inFile, _refersToSettingName)
             End Get
         End Property
 

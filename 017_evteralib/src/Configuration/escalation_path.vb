@@ -41,8 +41,7 @@ Namespace Configuration
             Levels.Clear()
             ' Levels keep document order, which is the order ToAlgorithmStringSingleLine shows.
             For Each node In FetchList(nav, GetType(escalation_level))
-                Dim el = DirectCast(node, escalation_level)
-                Levels.Add(el)
+                Levels.Add(DirectCast(node, escalation_level))
             Next
         End Sub
 

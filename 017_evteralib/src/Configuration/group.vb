@@ -53,8 +53,7 @@ Namespace Configuration
             If ListExists(nav, GetType([when])) Then
                 Whens = New when_list
                 For Each node In FetchList(nav, GetType([when]))
-                    Dim w = DirectCast(node, [when])
-                    Whens.Add(w)
+                    Whens.Add(DirectCast(node, [when]))
                 Next
             End If
         End Sub

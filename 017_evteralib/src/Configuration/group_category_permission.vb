@@ -51,8 +51,7 @@ Namespace Configuration
             ' Clearing first means reloading does not append to earlier levels.
             EscalationLevels.Clear()
             For Each node In FetchList(nav, GetType(escalation_level))
-                Dim el = DirectCast(node, escalation_level)
-                EscalationLevels.Add(el)
+                EscalationLevels.Add(DirectCast(node, escalation_level))
             Next
         End Sub
 

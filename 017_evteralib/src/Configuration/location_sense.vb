@@ -89,9 +89,7 @@ Namespace Configuration
         ''' </summary>
         Public Shared Function [Default]() As Object
 
-            Dim ls As New location_sense
-
-            Return ls
+            Return New location_sense
         End Function
     End Class
 

@@ -47,9 +47,7 @@ Namespace Configuration
 			Get
 				' The hotkey is kept as one combined Keys value, and each read builds a new
 				' wrapper, so changes must be assigned through the setter.
-				Dim ret As HotkeyAndModifiers = New HotkeyAndModifiers(_triggeredByHotKey)
-
-				Return ret
+				Return New HotkeyAndModifiers(_triggeredByHotKey)
 			End Get
 
 			Set(ByVal value As HotkeyAndModifiers)

@@ -9,8 +9,7 @@ Namespace InstallerCustomAction
         Private Shared ReadOnly myTrace As TraceSource = New TraceSource(GetType(PrepareDeviceId).FullName)
 
         Private Shared Function PathToFile() As String
-            Dim me_appData As String = MyFolders.ApplicationData()
-            Return System.IO.Path.Combine(me_appData, "station.xml")
+            Return System.IO.Path.Combine(MyFolders.ApplicationData(), "station.xml")
         End Function
 
         ''' <summary>Adds a device_id setting to the station settings if it has none</summary>

@@ -15,15 +15,13 @@ Public Class PrepareEventLog
     ''' System.Reflection
     ''' </remarks>
     Private Shared Function SourceCreationParams() As Object
-        Dim myAssembly = Reflection.Assembly.GetExecutingAssembly
-        Dim myDLL As String = myAssembly.Location
+        Dim myDLL As String = Reflection.Assembly.GetExecutingAssembly.Location
         ' The source "EVTERA Service" is registered under the log "EVTERA", and its message
         ' texts are expected in lgbeventlogmsgs.dll in the same folder as this assembly.
-        Dim esc As New EventSourceCreationData("EVTERA Service", "EVTERA") With {
+        Return New EventSourceCreationData("EVTERA Service", "EVTERA") With {
                                                                              .CategoryCount = 0,
                                                                              .MessageResourceFile = Path.Combine(Path.GetDirectoryName(myDLL), "lgbeventlogmsgs.dll")
                                                                          }
-        Return esc
     End Function
 
     ''' <summary>

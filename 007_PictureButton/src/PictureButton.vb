@@ -223,7 +223,7 @@ Public Class BiStatePictureButton
                 obrenix.lib.WinAPI.ReleaseCapture()
                 ' The message goes to the handle found by HandleOfParentForm. That handle is
                 ' IntPtr.Zero when no Form is among the parents.
-                obrenix.lib.WinAPI.SendMessage(HandleOfParentForm(), &HA1UI, New IntPtr(2), IntPtr.Zero)
+                obrenix.lib.WinAPI.SendMessage(HandleOfParentForm(), obrenix.lib.WinAPI.WM_NCLBUTTONDOWN, New IntPtr(2), IntPtr.Zero)
             End If
         End If
 
@@ -436,7 +436,7 @@ Public Class TriStatePictureButton
 
     Private Sub StopClickAndHoldTimer()
         ' -1 (Timeout.Infinite) for both values stops the timer.
-        _waitFor.Change(-1, -1)
+        _waitFor.Change(System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
     End Sub
 
     Private Sub TimerElapsed(ByVal stateInfo As Object)

@@ -446,8 +446,7 @@ Public Class TriStatePictureButton
         ' Held is marshalled to the UI thread with Invoke because it changes the image. If the
         ' mouse was released or left before the callback ran, nothing happens.
         If (_mouseDown AndAlso Me.InvokeRequired) Then
-            Dim ia As New MethodInvoker(AddressOf Held)
-            Me.Invoke(ia)
+            Me.Invoke(New MethodInvoker(AddressOf Held))
         End If
     End Sub
 

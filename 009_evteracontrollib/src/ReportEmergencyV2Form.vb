@@ -155,7 +155,7 @@ Public Class ReportEmergencyV2Form
                 Dim customAlert = _customAlerts(emergency.CategoryName)
                 Me.Text = String.Format(My.Resources.localisable.ReportEmergencyForm_TextWhenAlert_Raised,
                                         customAlert.DisplayName)
-                Dim imageForCustomAlert = CType(rm.GetObject(CStr(customAlert.ImageResourceName)), Bitmap)
+                Dim imageForCustomAlert = CType(rm.GetObject(customAlert.ImageResourceName), Bitmap)
 
                 If imageForCustomAlert Is Nothing Then imageForCustomAlert = CType(rm.GetObject("border_none"), Bitmap)
 

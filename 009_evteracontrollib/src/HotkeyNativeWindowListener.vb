@@ -39,9 +39,8 @@ Public Class HotkeyNativeWindowListener
     <PermissionSet(SecurityAction.Demand, Name:="FullTrust")> _
     Protected Overrides Sub WndProc(ByRef m As Message)
         Const WM_HOTKEY As Integer = &H312
-        Dim HOTKEY_PRESSED = m.Msg = WM_HOTKEY
 
-        If (HOTKEY_PRESSED) Then
+        If (m.Msg = WM_HOTKEY) Then
             ' For WM_HOTKEY, WParam holds the ID given to RegisterHotKey.
             _callback(CInt(m.WParam))
         End If

@@ -20,8 +20,7 @@ Public Class PublicResource
             ' False.
             Dim objResourceManager = New System.Resources.ResourceManager("evtera.control.lib.nonlocalisable", GetType(PublicResource).Assembly)
             If (objResourceManager IsNot Nothing AndAlso ResourceName IsNot Nothing) Then
-                Dim objResource As Object = objResourceManager.GetObject(ResourceName)
-                Return objResource IsNot Nothing
+                Return objResourceManager.GetObject(ResourceName) IsNot Nothing
             End If
             Return False
         Catch exp As Exception

@@ -459,8 +459,6 @@ Public Class ReportEmergencyV2Form
     End Function
 
     Private Function GetLatestColleagueList() As ColleagueList
-        Dim theResponse As ColleagueList
-
         Dim e As New MessageToSendEventArgs With {.ToSend = IPM.Message.GetColleagueList.Prepare}
 
         RaiseEvent OnMessageToSend(Me, e)
@@ -474,9 +472,7 @@ Public Class ReportEmergencyV2Form
         End If
 
         ' Any reply of another message type throws InvalidCastException here.
-        theResponse = CType(e.Response, IPM.Message.AckGetColleagueList).Colleagues
-
-        Return theResponse
+        Return CType(e.Response, IPM.Message.AckGetColleagueList).Colleagues
     End Function
 
     Private Function IncreaseInterval(current As Integer, min As Integer, max As Integer, rate As Decimal) As Integer

@@ -223,11 +223,11 @@ Module Main
     End Function
 
     Private Function AboutMsg() As String
-        Return CStr(("Example Alert Command Line Interface" & vbCrLf & "Copyright Example Alert (http://www.alert.example)" & vbCrLf & "CLR: " & Environment.Version.ToString() + vbCrLf & "Version: " & VersionInfo.MyFileVersion.ToString()))
+        Return "Example Alert Command Line Interface" & vbCrLf & "Copyright Example Alert (http://www.alert.example)" & vbCrLf & "CLR: " & Environment.Version.ToString() + vbCrLf & "Version: " & VersionInfo.MyFileVersion.ToString()
     End Function
 
     Private Function HelpMsg() As String
-        Return CStr("QUIT (or EXIT): Ends program" & vbCrLf & "? (or HELP) displays command line help" & vbCrLf & "emergency [category]" & vbCrLf & "emergencyover n" & vbCrLf & "attend n" & vbCrLf & "start" & vbCrLf & "end" & vbCrLf & "lastuseractivity" & vbCrLf & "list types|emergencies|colleagues|*" & vbCrLf & "mode FR|JT" & vbCrLf & "refresh site|licence|*" & vbCrLf & "setlocationname xxx" & vbCrLf & "setusername uuuu")
+        Return "QUIT (or EXIT): Ends program" & vbCrLf & "? (or HELP) displays command line help" & vbCrLf & "emergency [category]" & vbCrLf & "emergencyover n" & vbCrLf & "attend n" & vbCrLf & "start" & vbCrLf & "end" & vbCrLf & "lastuseractivity" & vbCrLf & "list types|emergencies|colleagues|*" & vbCrLf & "mode FR|JT" & vbCrLf & "refresh site|licence|*" & vbCrLf & "setlocationname xxx" & vbCrLf & "setusername uuuu"
     End Function
 
     Private Sub LocationChanged(newLocationName As String, newGroupId As Integer)

@@ -159,11 +159,11 @@ Module Main
 
     Private Sub ShowAttendee(e As Emergency, helpersPlatform As evtera.lib.Misc.Platforms, helpersLocationName As String, helpersName As String)
         With e
-            Dim en = New PersonAndPlace(e.Platform, e.AtLocationName, e.Username, AtSymbol).Description()
-            Dim hn = New PersonAndPlace(helpersPlatform, helpersLocationName, helpersName, AtSymbol).Description()
-            Dim ec = .CategoryName
-            If String.IsNullOrEmpty(ec) Then
-                ec = "[UNCATEGORISED]"
+            Dim raiserDescription = New PersonAndPlace(e.Platform, e.AtLocationName, e.Username, AtSymbol).Description()
+            Dim helperDescription = New PersonAndPlace(helpersPlatform, helpersLocationName, helpersName, AtSymbol).Description()
+            Dim categoryName = .CategoryName
+            If String.IsNullOrEmpty(categoryName) Then
+                categoryName = "[UNCATEGORISED]"
             End If
 
             ' The String array is cast to Object() so it is passed as the whole format argument
@@ -172,7 +172,7 @@ Module Main
                         "{0}: {1} is attending {2} raised by {3}",
                         ConsoleColor.Green,
                         ConsoleColor.Black, CType(
-                            New String() {e.ShortId, hn, ec, en},
+                            New String() {e.ShortId, helperDescription, categoryName, raiserDescription},
                             Object()))
         End With
     End Sub
@@ -460,21 +460,21 @@ Module Main
             _escalators(msgIn.ID).ResponseReceived(msgIn)
         End If
 
-        Dim EO = _emergencies.Find(msgIn.ID)
+        Dim theEmergency = _emergencies.Find(msgIn.ID)
 
-        If EO IsNot Nothing Then
+        If theEmergency IsNot Nothing Then
             ' Only the first over for an active emergency clears and shows it. Repeats and unknown
             ' IDs are just acknowledged.
-            If EO.Active Then
-                EO.AllClear()
+            If theEmergency.Active Then
+                theEmergency.AllClear()
 
                 ' As with raising, the location that raised it is not shown the all-clear.
-                If EO.SameLocation(_locationController.LocationName) Then
+                If theEmergency.SameLocation(_locationController.LocationName) Then
                     Return Message.Ack.PrepareSuccess
                 End If
 
-                If EO.AimedAtGroup(_locationController.GroupId) Then
-                    ShowEmergencyOver(EO)
+                If theEmergency.AimedAtGroup(_locationController.GroupId) Then
+                    ShowEmergencyOver(theEmergency)
                 End If
             End If
         End If
@@ -571,11 +571,11 @@ Module Main
     End Sub
 
     Private Sub Escalator_OnFinished(sender As Object, e As EscalatorFinishedEventArgs)
-        Dim EsclatorFinished As Escalator = CType(sender, Escalator)
+        Dim finishedEscalator As Escalator = CType(sender, Escalator)
         ' Removed from the dictionary before Dispose, so no later attend or over message reaches a
         ' disposed escalator.
         _escalators.Remove(e.Emergency.ID)
-        EsclatorFinished.Dispose()
+        finishedEscalator.Dispose()
     End Sub
 
     Private Sub Escalator_OnSend(sender As Object, e As EscalatorSendEventArgs)

@@ -204,17 +204,17 @@ Partial Public Class MainForm
         End If
 
         ' Obtain the list custom alerts this device's location is *authorised* to raise.
-        Dim _alerts = _locationController.CustomAlertsICanRaise
+        Dim alerts = _locationController.CustomAlertsICanRaise
 
         ' If there is only one item in the list (the default panic button) then our menu control isnt needed.
-        CustomAlertsToolStripMenuItem.Visible = _alerts.Count > 1
+        CustomAlertsToolStripMenuItem.Visible = alerts.Count > 1
 
         ' Add each alert type into the menu, ensuring the default is marked up with '(default)' in the text
         Dim ImageAvailable = True
         ' Menu order follows ArraySequencedForDisplay. Default alert types are not checked for a
         ' resource image, and any number of missing images queues a single notification after the
         ' loop.
-        For Each aType In _alerts.ArraySequencedForDisplay
+        For Each aType In alerts.ArraySequencedForDisplay
             AddCustomAlertMenuItem(aType)
             ' Check each image to ensure it is available
             If Not aType.IsDefault Then ImageAvailable = ImageAvailable AndAlso evtera.control.lib.PublicResource.resource_exists(aType.ImageResourceName)
@@ -225,7 +225,7 @@ Partial Public Class MainForm
 
         ' Attempt to select the previously selected custom alert type 
         If previouslySelectedAlertKey IsNot Nothing AndAlso
-           _alerts.ContainsKey(previouslySelectedAlertKey) Then
+           alerts.ContainsKey(previouslySelectedAlertKey) Then
             ' The key is tested against the authorised list here, but
             ' SetCurrentlySelectedCustomAlert validates it against all site alerts, so it must be
             ' present in both.
@@ -235,7 +235,7 @@ Partial Public Class MainForm
 
         ' That didnt work because the alert type is no longer available, select RFA if there is one otherwise the last item in the list.
         ' Caller to show the user an error as to why their live panic mode was cancelled.
-        Dim newDefault = _alerts.GetItemOrAGoodDefault(previouslySelectedAlertKey)
+        Dim newDefault = alerts.GetItemOrAGoodDefault(previouslySelectedAlertKey)
 
         ' The replacement is announced only while the button is Good; otherwise the
         ' switch below happens without a notification.
@@ -254,7 +254,7 @@ Partial Public Class MainForm
     Private Sub AddCustomAlertMenuItem(customAlert As custom_alert)
         If customAlert Is Nothing Then Throw New ArgumentNullException("customAlert")
 
-        Dim _thisControl As ToolStripMenuItem
+        Dim theMenuItem As ToolStripMenuItem
         Dim displayName = customAlert.DisplayNameShortcutCharEscaped
 
         ' The "(default)" label follows the shared settings' DefaultCustomAlertKey, not
@@ -266,26 +266,26 @@ Partial Public Class MainForm
         ' CheckOnClick flips Checked before the Click handler runs, so CustomAlertsMenuItems_Click
         ' re-checks every item afterwards; without that, clicking the already checked item would
         ' leave no item checked.
-        _thisControl = New ToolStripMenuItem(displayName) With {
+        theMenuItem = New ToolStripMenuItem(displayName) With {
             .Tag = customAlert.Key,
             .CheckOnClick = True
         }
 
         ' add click-handler to toolstrip button
-        AddHandler _thisControl.Click, AddressOf CustomAlertsMenuItems_Click
+        AddHandler theMenuItem.Click, AddressOf CustomAlertsMenuItems_Click
 
         ' add custom alert menu item to toolstrip
-        CustomAlertsToolStripMenuItem.DropDownItems.Add(_thisControl)
+        CustomAlertsToolStripMenuItem.DropDownItems.Add(theMenuItem)
     End Sub
 
     Private Sub AppearanceToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles NotificationAreaAndDesktopToolStripMenuItem.Click, NotificationAreaOnlyToolStripMenuItem.Click
         ' Need to reload action settings in case the user has changed their mind since launching the sub app
-        Dim bgs = ralrobex.Configuration.user_settings.Fetch
+        Dim userSettings = ralrobex.Configuration.user_settings.Fetch
         ' Enum.Parse, reached through the UIModes type, needs the item's Tag to name a UIModes
         ' member or it throws ArgumentException; the setting is persisted before the menu checks
         ' change.
-        bgs.UIMode = ralrobex.Misc.UIModes.Parse(GetType(Misc.UIModes), CType(sender, ToolStripMenuItem).Tag)
-        bgs.Persist()
+        userSettings.UIMode = ralrobex.Misc.UIModes.Parse(GetType(Misc.UIModes), CType(sender, ToolStripMenuItem).Tag)
+        userSettings.Persist()
         For Each mnuItem As ToolStripMenuItem In AppearanceToolStripMenuItem.DropDownItems
             ' Compared by reference to the clicked item, so exactly one appearance item ends up
             ' checked.

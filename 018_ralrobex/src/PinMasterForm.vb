@@ -16,13 +16,13 @@ Public Class PinMasterForm
 #End Region
 
     Private Sub PopulateFields()
-        Dim ajok As Joker = Joker.FromFile
-        If ajok.InPlay Then
+        Dim theJoker As Joker = Joker.FromFile
+        If theJoker.InPlay Then
             ' An expiry today shows only the time of day.
-            If (ajok.Expiry.Date = DateTime.Today) Then
-                StatusField.Text = String.Format("Pinned until {0}", ajok.Expiry.TimeOfDay)
+            If (theJoker.Expiry.Date = DateTime.Today) Then
+                StatusField.Text = String.Format("Pinned until {0}", theJoker.Expiry.TimeOfDay)
             Else
-                StatusField.Text = String.Format("Pinned until {0}", ajok.Expiry)
+                StatusField.Text = String.Format("Pinned until {0}", theJoker.Expiry)
             End If
         Else
             StatusField.Text = "Unpinned"

@@ -104,16 +104,16 @@ Public Class SettingsForm
             Return
         End Try
         Dim mostRecentContents = evtera.lib.Configuration.site_settings.Fetch
-        Dim warnAboutAge As Boolean
+        Dim newerThanLocalCopy As Boolean
         ' The import goes ahead only when there is no local copy or the file is strictly newer
         ' than it. Equal times are refused: a local copy written at 10:00 blocks a file also
         ' stamped 10:00.
         If mostRecentContents.Exists Then
-            warnAboutAge = (theServer.LastModified > mostRecentContents.LastWriteTime)
+            newerThanLocalCopy = (theServer.LastModified > mostRecentContents.LastWriteTime)
         Else
-            warnAboutAge = True
+            newerThanLocalCopy = True
         End If
-        If Not warnAboutAge Then
+        If Not newerThanLocalCopy Then
             MessageBox.Show(Me,
                             String.Format(My.Resources.localisable.SettingsForm_ImportSettingsFile_FileIsOlderWarningText, vbCrLf, mostRecentContents.LastWriteTime, theServer.LastModified),
                             My.Resources.localisable.SettingsForm_ImportSettingsFile_FileIsOlderWarningCaption,
@@ -536,10 +536,10 @@ Public Class SettingsForm
             Return
         End If
         Dim anItem As ListViewItem = HardwareSwitchesListView.SelectedItems(0)
-        Dim anIdentity = CType(anItem.Tag, evtera.lib.Configuration.hardware_switch)
+        Dim aHardwareSwitch = CType(anItem.Tag, evtera.lib.Configuration.hardware_switch)
         ' Only user-administered switch types may be removed. Removal affects the list only until
         ' OK saves it.
-        If Not evtera.lib.Misc.UserAdministeredSwitchType(anIdentity.SwitchType) Then
+        If Not evtera.lib.Misc.UserAdministeredSwitchType(aHardwareSwitch.SwitchType) Then
             MessageBox.Show(Me,
                             My.Resources.localisable.SettingsForm_SwitchCannotBeDeleted_Message_Text,
                             My.Resources.localisable.SettingsForm_SwitchCannotBeDeleted_Message_Caption,

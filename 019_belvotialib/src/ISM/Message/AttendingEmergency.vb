@@ -73,7 +73,7 @@ Namespace ISM.Message
 
             Using reader = New BinaryReader(fromStream)
                 Dim tmps As String
-                Dim tmpsidBin As Integer
+                Dim groupsLength As Integer
 
                 'id as byte[]
                 _ID = New Guid(reader.ReadBytes(16))
@@ -96,10 +96,10 @@ Namespace ISM.Message
                 _RaisedInGroupId = reader.ReadInt32
 
                 'byte array of groups
-                tmpsidBin = reader.ReadInt32
+                groupsLength = reader.ReadInt32
                 ' The group bytes carry an Int32 length prefix. ReadBytes returns fewer bytes,
                 ' rather than throwing, if the stream ends early.
-                Dim All As Byte() = reader.ReadBytes(tmpsidBin)
+                Dim All As Byte() = reader.ReadBytes(groupsLength)
 
                 _TargetGroups = New evtera.lib.AssistanceGroupIdList(All)
 

@@ -99,9 +99,9 @@ Namespace ISM.Message
                 groupsLength = reader.ReadInt32
                 ' The group bytes carry an Int32 length prefix. ReadBytes returns fewer bytes,
                 ' rather than throwing, if the stream ends early.
-                Dim All As Byte() = reader.ReadBytes(groupsLength)
+                Dim groupBytes As Byte() = reader.ReadBytes(groupsLength)
 
-                _TargetGroups = New evtera.lib.AssistanceGroupIdList(All)
+                _TargetGroups = New evtera.lib.AssistanceGroupIdList(groupBytes)
 
                 'string SID
                 tmps = reader.ReadString

@@ -279,16 +279,16 @@ Public Class Emergency
                                    contactTelephoneNumber As String,
                                    platform As evtera.lib.Misc.Platforms) As Emergency
 
-        Dim Cfg As MyNetwork = MyNetwork.GetInstance()
+        Dim network As MyNetwork = MyNetwork.GetInstance()
         ' The header station fields and the RaisedAt fields come from the same network instance
         ' and device id, so a freshly prepared alert reports the same station in both places.
         Dim Result As New Emergency With {
-            .StationIP = Cfg.IPAddress,
+            .StationIP = network.IPAddress,
             .StationId = station_settings.Fetch.DeviceId,
             ._id = id,
             ._categoryName = categoryName,
             ._raisedAtStationId = station_settings.Fetch.DeviceId,
-            ._raisedAtStationIP = Cfg.IPAddress,
+            ._raisedAtStationIP = network.IPAddress,
             ._raisedBySessionId = sessionSID,
             ._atLocationName = atLocationName,
             ._inGroupId = inGroupId,
@@ -483,9 +483,9 @@ Public Class EmergencyOver
     Public Shared Function Prepare(id As Guid,
                                    atLocationName As String) As EmergencyOver
 
-        Dim Cfg As MyNetwork = MyNetwork.GetInstance()
+        Dim network As MyNetwork = MyNetwork.GetInstance()
         Dim Result As New EmergencyOver With {
-            .StationIP = Cfg.IPAddress,
+            .StationIP = network.IPAddress,
             .StationId = station_settings.Fetch.DeviceId,
             ._id = id,
             ._atLocationName = atLocationName
@@ -571,9 +571,9 @@ Public Class Goodbye
     ''' </summary>
     ''' <returns></returns>
     Public Shared Function Prepare() As Goodbye
-        Dim Cfg As MyNetwork = MyNetwork.GetInstance()
+        Dim network As MyNetwork = MyNetwork.GetInstance()
         Dim Result As New Goodbye With {
-            .StationIP = Cfg.IPAddress,
+            .StationIP = network.IPAddress,
             .StationId = station_settings.Fetch.DeviceId}
         Return Result
     End Function

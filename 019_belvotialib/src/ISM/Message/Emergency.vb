@@ -354,7 +354,7 @@ Public Class Emergency
     ''' runs only while savingNeeded is still positive. savingNeeded is counted in bytes of the
     ''' given encoding, and UTF-8 is the default.
     ''' </summary>
-    Private Function IInterStationMessage_Shrink(savingNeeded As Integer,
+    Private Function Shrink(savingNeeded As Integer,
                                     Optional encoding As Text.Encoding = Nothing) As IInterStationMessage Implements IShrinkableMessage.Shrink
         ' A non-positive request returns this same instance, not a copy, and HasBeenShrunken stays
         ' False.

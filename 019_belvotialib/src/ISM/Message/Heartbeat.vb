@@ -49,7 +49,7 @@ Public Class Heartbeat
 
   Public Function GetPayload() As IO.Stream Implements IInterStationMessage.GetPayload
     Dim buf As New IO.MemoryStream
-    Dim s As New IO.BinaryWriter(CType(buf, IO.Stream))
+    Dim s As New IO.BinaryWriter(buf)
     s.Write(_HostName)
     s.Write(_Version.ToString)
     s.Write(_LogonSessions.Count)

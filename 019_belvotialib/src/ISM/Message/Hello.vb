@@ -27,7 +27,7 @@ Public Class Hello
 
   Public Function GetPayload() As IO.Stream Implements IInterStationMessage.GetPayload
     Dim buf As New IO.MemoryStream
-    Dim s As New IO.BinaryWriter(CType(buf, IO.Stream))
+    Dim s As New IO.BinaryWriter(buf)
     s.Flush()
     Return buf
   End Function

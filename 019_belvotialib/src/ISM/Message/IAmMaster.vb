@@ -63,7 +63,7 @@ Public Class IAmMaster
     Dim buf As New IO.MemoryStream
     ' The writer is not disposed because disposing it would close buf. buf is returned positioned
     ' at its end, so a reader must rewind it first.
-    Dim s As New IO.BinaryWriter(CType(buf, IO.Stream))
+    Dim s As New IO.BinaryWriter(buf)
 
     s.Write(String.Empty) ' filler for compatibility with NotifyStateChange
     s.Write(Me._SiteConfigurationLastModified.Ticks)

@@ -72,7 +72,7 @@ Public Class InterSubnetHeartbeat
 
   Public Function GetPayload() As IO.Stream Implements IInterStationMessage.GetPayload
     Dim buf As New IO.MemoryStream
-    Dim s As New IO.BinaryWriter(CType(buf, IO.Stream))
+    Dim s As New IO.BinaryWriter(buf)
 
     s.Write(_Subnet.ToString)
 

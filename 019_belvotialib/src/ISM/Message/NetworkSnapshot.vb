@@ -40,7 +40,7 @@ Public Class NetworkSnapshot
 
   Public Function GetPayload() As IO.Stream Implements IInterStationMessage.GetPayload
     Dim buf As New IO.MemoryStream
-    Dim s As New IO.BinaryWriter(CType(buf, IO.Stream))
+    Dim s As New IO.BinaryWriter(buf)
     s.Write(_Stations.Count)
     For Each station As Station In _Stations.Values
       s.Write(station.ID.GetAddressBytes)

@@ -38,7 +38,7 @@ Public Class OfferLicence
 
   Public Function GetPayload() As IO.Stream Implements IInterStationMessage.GetPayload
     Dim buf As New IO.MemoryStream
-    Dim s As New IO.BinaryWriter(CType(buf, IO.Stream))
+    Dim s As New IO.BinaryWriter(buf)
 
     If Me._Licence Is Nothing Then
       ' Writes a 4-byte Int32 0, which Create reads as the length.

@@ -83,7 +83,7 @@ Public Class Refresh
 
   Public Function GetPayload() As IO.Stream Implements IInterStationMessage.GetPayload
     Dim buf As New IO.MemoryStream
-    Dim s As New IO.BinaryWriter(CType(buf, IO.Stream))
+    Dim s As New IO.BinaryWriter(buf)
 
     ' Order must match Create: options, settings string, Int64 ticks, then Int32 licence length
     ' with its bytes.

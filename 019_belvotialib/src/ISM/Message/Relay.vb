@@ -37,7 +37,7 @@ Public Class Relay
 
   Public Function GetPayload() As IO.Stream Implements IInterStationMessage.GetPayload
     Dim buf As New IO.MemoryStream
-    Dim s As New IO.BinaryWriter(CType(buf, IO.Stream))
+    Dim s As New IO.BinaryWriter(buf)
     s.Write(_ID.ToByteArray)
     s.Write(CByte(_Message.MessageType))
     s.Write(_Message.StationId.GetAddressBytes)

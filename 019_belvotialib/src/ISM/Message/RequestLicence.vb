@@ -30,7 +30,7 @@ Public Class RequestLicence
 
   Public Function GetPayload() As IO.Stream Implements IInterStationMessage.GetPayload
     Dim buf As New IO.MemoryStream
-    Dim s As New IO.BinaryWriter(CType(buf, IO.Stream))
+    Dim s As New IO.BinaryWriter(buf)
     s.Write(_ReplyPort)
     s.Flush()
     Return buf

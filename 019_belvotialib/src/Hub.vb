@@ -233,8 +233,7 @@ Partial Public Class Hub
             Case TypeOf msg Is IPMMessage.GetStatus
                 Return IPMMessage.AckGetStatus.Prepare(Master.Address, Master.Joker)
             Case TypeOf msg Is IPMMessage.PinMaster
-                Dim j = Joker.Play(CType(msg, IPMMessage.PinMaster).Duration)
-                j.Save()
+                Joker.Play(CType(msg, IPMMessage.PinMaster).Duration).Save()
                 TakeMaster()
             Case TypeOf msg Is IPMMessage.Refresh
                 Refresh(CType(msg, IPMMessage.Refresh).Options)

@@ -454,7 +454,7 @@ Namespace ISM.Message
             ' argument is stored as given without validation, so the preconditions of GetPayload
             ' still apply.
             Dim net As MyNetwork = MyNetwork.GetInstance()
-            Dim result As New AttendingEmergency With {
+            Return New AttendingEmergency With {
                 .StationIP = net.IPAddress,
                 .StationId = evtera.lib.Configuration.station_settings.Fetch().DeviceId,
                 ._ID = id,
@@ -478,7 +478,6 @@ Namespace ISM.Message
                 ._ResponseFromPlatform = responseFromPlatform,
                 ._HasBeenShrunken = False
             }
-            Return result
         End Function
 
         ''' <summary>

@@ -63,13 +63,12 @@ Namespace ISM.Message
 
         Public Shared Function Prepare(ChannelName As String, Responders As Integer) As AvailableResponderCount
             Dim net As MyNetwork = MyNetwork.GetInstance()
-            Dim result As New AvailableResponderCount With {
+            Return New AvailableResponderCount With {
                 ._ChannelName = ChannelName,
                 ._Responders = Responders,
                 .StationId = evtera.lib.Configuration.station_settings.Fetch().DeviceId,
                 .StationIP = net.IPAddress
             }
-            Return result
         End Function
 
         ''' <summary>

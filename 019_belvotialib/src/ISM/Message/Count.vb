@@ -64,13 +64,12 @@ Namespace ISM.Message
 
         Public Shared Function Prepare(WindowsStations As Integer, MobileStations As Integer) As Count
             Dim net As MyNetwork = MyNetwork.GetInstance()
-            Dim result As New Count With {
+            Return New Count With {
                 ._WindowsStations = WindowsStations,
                 ._MobileStations = MobileStations,
                 .StationId = evtera.lib.Configuration.station_settings.Fetch().DeviceId,
                 .StationIP = net.IPAddress
             }
-            Return result
         End Function
 
         ''' <summary>

@@ -282,7 +282,7 @@ Public Class Emergency
         Dim network As MyNetwork = MyNetwork.GetInstance()
         ' The header station fields and the RaisedAt fields come from the same network instance
         ' and device id, so a freshly prepared alert reports the same station in both places.
-        Dim Result As New Emergency With {
+        Return New Emergency With {
             .StationIP = network.IPAddress,
             .StationId = station_settings.Fetch.DeviceId,
             ._id = id,
@@ -299,8 +299,6 @@ Public Class Emergency
             ._contactTelephoneNumber = contactTelephoneNumber,
             ._platform = platform,
             ._hasBeenShrunken = False}
-
-        Return Result
     End Function
 
     ''' <summary>
@@ -484,14 +482,12 @@ Public Class EmergencyOver
                                    atLocationName As String) As EmergencyOver
 
         Dim network As MyNetwork = MyNetwork.GetInstance()
-        Dim Result As New EmergencyOver With {
+        Return New EmergencyOver With {
             .StationIP = network.IPAddress,
             .StationId = station_settings.Fetch.DeviceId,
             ._id = id,
             ._atLocationName = atLocationName
             }
-
-        Return Result
     End Function
 
     ''' <summary>
@@ -572,10 +568,9 @@ Public Class Goodbye
     ''' <returns></returns>
     Public Shared Function Prepare() As Goodbye
         Dim network As MyNetwork = MyNetwork.GetInstance()
-        Dim Result As New Goodbye With {
+        Return New Goodbye With {
             .StationIP = network.IPAddress,
             .StationId = station_settings.Fetch.DeviceId}
-        Return Result
     End Function
 
     Public Overrides Function GetPayloadParts() As Object Implements IInterStationMessage.GetPayloadParts

@@ -80,7 +80,7 @@ Public MustInherit Class AbstractMessage
         Get
             ' The mask 6 is RelayedFromSubnet (2) Or RelayedFromBridge (4); SentBySubnetMaster (1)
             ' on its own gives False.
-            Return (Me._headerFlags And 6) > 0
+            Return (Me._headerFlags And (ISM.Options.RelayedFromSubnet Or ISM.Options.RelayedFromBridge)) > 0
         End Get
     End Property
 

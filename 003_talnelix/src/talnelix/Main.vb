@@ -146,12 +146,12 @@ Namespace talnelix
                     ShowLine("No stations")
                 Else
                     Dim i As Integer = 0
-                    For Each s1 In _hub.Stations.Values
+                    For Each station In _hub.Stations.Values
                         i += 1
                         ' CInt rounds to the nearest whole second, with halves going to the even
                         ' number, so 12.5 s shows as 12s.
-                        ShowLine("{0,-3} {1,-12} {2,-15} {3,-20} {4,-15} {5,-3} {6,3:d}s", i, s1.ID, s1.IP, s1.HostName, s1.Version, s1.LogonSessions().Count,
-                                 CInt(s1.PeriodSinceLastHeartbeat.TotalSeconds))
+                        ShowLine("{0,-3} {1,-12} {2,-15} {3,-20} {4,-15} {5,-3} {6,3:d}s", i, station.ID, station.IP, station.HostName, station.Version, station.LogonSessions().Count,
+                                 CInt(station.PeriodSinceLastHeartbeat.TotalSeconds))
                     Next
                 End If
             End If

@@ -29,9 +29,7 @@ Public Class DateHelper
     ''' </summary>
     Public Shared Function UNIXTimeEpoch() As DateTime
         ' Kind is Utc, so ToLocalTime and the subtraction treat the epoch as UTC.
-        Dim retVal As Date = New DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc)
-
-        Return retVal
+        Return New DateTime(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc)
     End Function
 
     ''' <summary>

@@ -5,8 +5,7 @@ Public Class Explorer
 
     Private Shared Sub Launch(switches As String())
         ' Switches are comma-joined as explorer expects, e.g. "/e,/select,C:\a.txt".
-        Dim args = String.Join(",", switches)
-        Process.Start("explorer.exe", args)
+        Process.Start("explorer.exe", String.Join(",", switches))
     End Sub
 
     ''' <summary>

@@ -19,11 +19,10 @@ Public Module StringHelper
         ' then there is a mismatch.
         If betweenQuotes Then _
         Throw New ArgumentException("contains mismatched quote ("")", "data")
-        Dim parts As String() = sb.ToString().Split(
+        Return sb.ToString().Split(
             {vbCr},
             StringSplitOptions.RemoveEmptyEntries
         )
-        Return parts
     End Function
 
     Public Function EllipsizeByDiff(ByVal value As String,

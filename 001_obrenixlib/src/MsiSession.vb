@@ -14,21 +14,21 @@ Public Class MsiSession
     ''' 0x04000000.
     ''' </summary>
     Enum InstallMessageType As Integer
-        FATALEXIT = CInt(&H0)
-        [ERROR] = CInt(&H1000000)
-        WARNING = CInt(&H2000000)
-        USER = CInt(&H3000000)
-        [INFO] = CInt(&H4000000)
-        FILESINUSE = CInt(&H5000000)
-        RESOLVESOURCE = CInt(&H6000000)
-        OUTOFDISKSPACE = CInt(&H7000000)
-        ACTIONSTART = CInt(&H8000000)
-        ACTIONDATA = CInt(&H9000000)
-        PROGRESS = CInt(&HA000000)
-        COMMONDATA = CInt(&HB000000)
-        [INITIALIZE] = CInt(&HC000000)
-        [TERMINATE] = CInt(&HD000000)
-        SHOWDIALOG = CInt(&HE000000)
+        FATALEXIT = &H0
+        [ERROR] = &H1000000
+        WARNING = &H2000000
+        USER = &H3000000
+        [INFO] = &H4000000
+        FILESINUSE = &H5000000
+        RESOLVESOURCE = &H6000000
+        OUTOFDISKSPACE = &H7000000
+        ACTIONSTART = &H8000000
+        ACTIONDATA = &H9000000
+        PROGRESS = &HA000000
+        COMMONDATA = &HB000000
+        [INITIALIZE] = &HC000000
+        [TERMINATE] = &HD000000
+        SHOWDIALOG = &HE000000
     End Enum 'enum _INSTALLMESSAGE
 
 

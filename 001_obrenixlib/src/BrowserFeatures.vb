@@ -22,10 +22,10 @@ Public Class BrowserFeatures
         Using hkcu As RegistryKey = Registry.CurrentUser
             ' CreateSubKey opens the key when it already exists, so repeated calls overwrite the
             ' value instead of failing.
-            Using fb_browser_emulation As RegistryKey = hkcu.CreateSubKey(regKeyPath, RegistryKeyPermissionCheck.ReadWriteSubTree)
+            Using featureKey As RegistryKey = hkcu.CreateSubKey(regKeyPath, RegistryKeyPermissionCheck.ReadWriteSubTree)
                 ' Written under the current user's hive only, so other users are unaffected and no
                 ' elevation is needed.
-                fb_browser_emulation.SetValue(_appName, value, RegistryValueKind.DWord)
+                featureKey.SetValue(_appName, value, RegistryValueKind.DWord)
             End Using
         End Using
     End Sub

@@ -52,15 +52,15 @@ Class WFWithAdvancedSecurity
                     'Inbound traffic is blocked so we can't make changes that depend on inbound traffic.
                     Throw New InvalidOperationException("Changes will not take effect for the current profile because unsolicited inbound traffic is not allowed")
                 Case Else
-                    Dim fwname As Type = ProgIds.GetTypeFromProgID("HNetCfg.FWRule", False)
+                    Dim ruleType As Type = ProgIds.GetTypeFromProgID("HNetCfg.FWRule", False)
 
                     Dim rule As INetFwRule = Nothing
 
-                    If fwname IsNot Nothing Then
+                    If ruleType IsNot Nothing Then
                         ' Only MissingMethodException is swallowed, and it ends in the
                         ' TypeLoadException below. Any other creation failure propagates.
                         Try
-                            rule = CType(Activator.CreateInstance(fwname), INetFwRule)
+                            rule = CType(Activator.CreateInstance(ruleType), INetFwRule)
                         Catch ex As MissingMethodException
                         End Try
                     End If
@@ -117,8 +117,8 @@ Class WFWithAdvancedSecurity
     ''' Both ProgIDs must be registered. Nothing is instantiated here on Windows.
     ''' </summary>
     Public Shared Function IsInstalled() As Boolean
-        Dim fwname As Type = ProgIds.GetTypeFromProgID("HNetCfg.FwRule", False)
-        If fwname Is Nothing Then
+        Dim ruleType As Type = ProgIds.GetTypeFromProgID("HNetCfg.FwRule", False)
+        If ruleType Is Nothing Then
             Return False
         End If
 

@@ -71,44 +71,44 @@ Friend Module Program
 
         ' Each step returns 0 on success; any other value is returned at once and later steps are
         ' skipped, so the order below is part of the behaviour.
-        Dim myAction=MoveBadFilesAside.OnInstall
-        If myAction <> 0 Then
-            Return Task.FromResult(myAction)
+        Dim stepResult=MoveBadFilesAside.OnInstall
+        If stepResult <> 0 Then
+            Return Task.FromResult(stepResult)
         End If
-        myAction = StationSettingsMigration14178.OnInstall
-        If myAction <> 0 Then
-            Return Task.FromResult(myAction)
+        stepResult = StationSettingsMigration14178.OnInstall
+        If stepResult <> 0 Then
+            Return Task.FromResult(stepResult)
         End If
-        myAction = Folders.OnInstall
-        If myAction <> 0 Then
-            Return Task.FromResult(myAction)
+        stepResult = Folders.OnInstall
+        If stepResult <> 0 Then
+            Return Task.FromResult(stepResult)
         End If
-        myAction = PrepareEventLog.OnInstall
-        If myAction <> 0 Then
-            Return Task.FromResult(myAction)
+        stepResult = PrepareEventLog.OnInstall
+        If stepResult <> 0 Then
+            Return Task.FromResult(stepResult)
         End If
-        myAction = PrepareLicenceFile.OnInstall(msiFile.DirectoryName, activationCode)
-        If myAction <> 0 Then
-            Return Task.FromResult(myAction)
+        stepResult = PrepareLicenceFile.OnInstall(msiFile.DirectoryName, activationCode)
+        If stepResult <> 0 Then
+            Return Task.FromResult(stepResult)
         End If
-        myAction = PrepareDeviceId.OnInstall()
-        If myAction <> 0 Then
-            Return Task.FromResult(myAction)
+        stepResult = PrepareDeviceId.OnInstall()
+        If stepResult <> 0 Then
+            Return Task.FromResult(stepResult)
         End If
-        myAction = PrepareLocation.OnInstall(locationName, locationTelNumber, locationLat, locationLong, locationPrompt)
-        If myAction <> 0 Then
-            Return Task.FromResult(myAction)
+        stepResult = PrepareLocation.OnInstall(locationName, locationTelNumber, locationLat, locationLong, locationPrompt)
+        If stepResult <> 0 Then
+            Return Task.FromResult(stepResult)
         End If
-        myAction = PrepareMediaFolder.OnInstall(msiFile.DirectoryName)
-        If myAction <> 0 Then
-            Return Task.FromResult(myAction)
+        stepResult = PrepareMediaFolder.OnInstall(msiFile.DirectoryName)
+        If stepResult <> 0 Then
+            Return Task.FromResult(stepResult)
         End If
-        myAction = ProtectFiles.OnInstall
-        If myAction <> 0 Then
-            Return Task.FromResult(myAction)
+        stepResult = ProtectFiles.OnInstall
+        If stepResult <> 0 Then
+            Return Task.FromResult(stepResult)
         End If
         ' Every step returned 0, so this is 0.
-        Return Task.FromResult(myAction)
+        Return Task.FromResult(stepResult)
     End Function
 
     Public Sub Main(args As String())

@@ -25,7 +25,7 @@ Module Program
     Function RunActions(Optional ByVal runMinimised As Boolean = False) As Task(Of Integer)
         If runMinimised Then
             Dim w As IntPtr = obrenix.lib.WinAPI.GetConsoleWindow()
-            obrenix.lib.WinAPI.ShowWindow(w, 7)
+            obrenix.lib.WinAPI.ShowWindow(w, obrenix.lib.WinAPI.SW_SHOWMINNOACTIVE)
         End If
         Dim ret As Integer
         ret = evtera.lib.InstallerCustomAction.ProtectFiles.OnUninstall()

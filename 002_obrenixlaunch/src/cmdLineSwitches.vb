@@ -16,9 +16,8 @@ Class cmdLineSwitches
 
         Dim thisApp As String = IO.Path.GetFileName(Environment.GetCommandLineArgs()(0))
 
-        Dim msg As String = String.Format("{1} [-{2}=pid] filename [args] [-{3}]{0}where:{0}-{2}=pid: PID of a process that should complete before launching{0}filename: filename to launch{0}args: arguments to pass when launching{0}-{3} (or -{4}): displays this message",
+        Return String.Format("{1} [-{2}=pid] filename [args] [-{3}]{0}where:{0}-{2}=pid: PID of a process that should complete before launching{0}filename: filename to launch{0}args: arguments to pass when launching{0}-{3} (or -{4}): displays this message",
         vbCrLf, thisApp, SWITCH_NAME_WAITFOR, SWITCH_NAME_HELP, SWITCH_NAME_HELP_BRIEF)
-        Return msg
     End Function
 
 

@@ -19,18 +19,12 @@ Imports Xunit
 ''' made-up process ids, registered through the Hub's pipe as a client registers.
 ''' </summary>
 Public MustInherit Class WithAHub
-    Implements IDisposable
-    Protected ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "belvotialib.Tests." & Guid.NewGuid.ToString("N"))
+    Inherits InTempFolders
     Protected ReadOnly Service As New IPMClient(IPMHelper.IPM_PIPENAME_INTO_SERVICE)
     Protected Hub As Hub
     Private ReadOnly _clients As New List(Of IPMServer)
 
     Protected Sub New()
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Root, "data"))
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"))
-        MyFolders.Prepare()
-        site_settings.ForceRefresh()
-        station_settings.ForceRefresh()
         Dim site = site_settings.Fetch
         Dim port = CUShort(20000 + New Random().Next(20000))
         site.UDPPort = port
@@ -98,12 +92,12 @@ Public MustInherit Class WithAHub
         Return msg
     End Function
 
-    Public Overridable Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         For Each c In _clients
             c.Dispose()
         Next
         If Hub IsNot Nothing Then Hub.Dispose()
-        Directory.Delete(Root, True)
+        MyBase.Dispose()
     End Sub
 End Class
 

@@ -7,18 +7,8 @@ Imports Xunit
 ''' own.
 ''' </summary>
 Public Class InstallerTests
-    Implements IDisposable
-    Private ReadOnly _root As String = Path.Combine(Path.GetTempPath(), "evteraCA14178.Tests." & Guid.NewGuid.ToString("N"))
+    Inherits InTempFolders
     Private ReadOnly _log As New List(Of String)
-
-    Public Sub New()
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", _root)
-        Directory.CreateDirectory(MyFolders.ApplicationData)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(_root, True)
-    End Sub
 
     Private ReadOnly Property StationFile As String
         Get

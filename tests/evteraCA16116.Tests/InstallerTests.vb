@@ -8,19 +8,8 @@ Imports Xunit
 ''' Installer as /ln /tn /lat /long /lp, in a data folder of its own.
 ''' </summary>
 Public Class InstallerTests
-    Implements IDisposable
-    Private ReadOnly _root As String = Path.Combine(Path.GetTempPath(), "evteraCA16116.Tests." & Guid.NewGuid.ToString("N"))
+    Inherits InTempFolders
     Private ReadOnly _log As New List(Of String)
-
-    Public Sub New()
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", _root)
-        Directory.CreateDirectory(MyFolders.ApplicationData)
-        station_settings.ForceRefresh()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(_root, True)
-    End Sub
 
     Private Function Install(ParamArray parameters As String()) As station_settings
         Assert.Equal(0, InstallUtil.InstallUtil.Run(parameters.Append(GetType(evtera.CA16116.Installer).Assembly.Location).ToArray(), AddressOf _log.Add))

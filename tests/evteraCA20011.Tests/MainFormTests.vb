@@ -11,18 +11,7 @@ Imports Xunit
 ''' activation code is made, so Continue is never reached with a code that passes.
 ''' </summary>
 Public Class MainFormTests
-    Implements IDisposable
-    Private ReadOnly _root As String = Path.Combine(Path.GetTempPath(), "evteraCA20011.Tests." & Guid.NewGuid.ToString("N"))
-
-    Public Sub New()
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", _root)
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", _root)
-        Directory.CreateDirectory(MyFolders.ApplicationData)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(_root, True)
-    End Sub
+    Inherits InTempFolders
 
     Private Shared Function Friendly(Of T)(form As MainForm, name As String) As T
         Return CType(GetType(MainForm).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), T)
@@ -81,7 +70,7 @@ Public Class MainFormTests
     ''' </summary>
     <Fact>
     Public Sub AskingColleaguesShowsTheLicenceTheHubOfAnotherStationOffers()
-        Dim prefix = "ca" & New Random().Next(100000, 999999), site = Path.Combine(_root, "site")
+        Dim prefix = "ca" & New Random().Next(100000, 999999), site = Path.Combine(Root, "site")
         Stations(prefix, "up", site, "a:1", "b:1").WaitForExit()
         Dim hub As Process = Nothing
         Try

@@ -7,26 +7,14 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Points MyFolders at a fresh temp folder, drops every cached settings object and silences the
-''' alarm sound; Friend reads a designer field or a private member of the part's own classes.
+''' InTempFolders that also silences the alarm sound; Friend reads a designer field or a private
+''' member of the part's own classes.
 ''' </summary>
 Public MustInherit Class Station
-    Implements IDisposable
-    Protected ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "evteracontrollib.Tests." & Guid.NewGuid.ToString("N"))
+    Inherits InTempFolders
 
     Protected Sub New()
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Root, "data"))
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"))
-        MyFolders.Prepare()
-        site_settings.ForceRefresh()
-        station_settings.ForceRefresh()
-        shared_user_settings.ForceRefresh()
-        global_settings.ForceRefresh()
         shared_user_settings.Fetch().PlayAlarmSound = False
-    End Sub
-
-    Public Overridable Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(Root, True)
     End Sub
 
     Protected Shared Function Friendly(Of T)(owner As Object, name As String) As T

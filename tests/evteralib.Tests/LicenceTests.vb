@@ -10,18 +10,7 @@ Imports Xunit
 ''' </summary>
 <Collection("ApplicationData")>
 Public Class LicenceTests
-    Implements IDisposable
-    Private ReadOnly _home As String = Path.Combine(Path.GetTempPath(), "evteralib.Tests." & Guid.NewGuid.ToString("N"))
-
-    Public Sub New()
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", _home)
-        Directory.CreateDirectory(MyFolders.ApplicationData)
-        global_settings.ForceRefresh()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(_home, True)
-    End Sub
+    Inherits InTempFolders
 
     <Fact>
     Public Sub NoLicenceOrOneWithOnlyASiteIdIsRefused()

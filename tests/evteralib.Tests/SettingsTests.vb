@@ -6,26 +6,6 @@ Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>Points MyFolders at a fresh temp folder and drops every cached settings object.</summary>
-Public MustInherit Class InTempFolders
-    Implements IDisposable
-    Protected ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "evteralib.Tests." & Guid.NewGuid.ToString("N"))
-
-    Protected Sub New()
-        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Root, "data"))
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"))
-        MyFolders.Prepare()
-        site_settings.ForceRefresh()
-        station_settings.ForceRefresh()
-        shared_user_settings.ForceRefresh()
-        global_settings.ForceRefresh()
-    End Sub
-
-    Public Overridable Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(Root, True)
-    End Sub
-End Class
-
 Public Class SettingsTests
     Inherits InTempFolders
 

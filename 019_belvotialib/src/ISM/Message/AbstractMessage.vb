@@ -78,7 +78,7 @@ Public MustInherit Class AbstractMessage
     '''  RelayedFromSubnet or RelayedFromBridge</remarks>
     Public ReadOnly Property Relayed() As Boolean
         Get
-            ' The mask 6 is RelayedFromSubnet (2) Or RelayedFromBridge (4); SentBySubnetMaster (1)
+            ' Either relay flag, RelayedFromSubnet (2) or RelayedFromBridge (4), counts; SentBySubnetMaster (1)
             ' on its own gives False.
             Return (Me._headerFlags And (ISM.Options.RelayedFromSubnet Or ISM.Options.RelayedFromBridge)) > 0
         End Get

@@ -12,13 +12,18 @@ Public Class ComputerSID
 	''' </summary>
 	Public Shared Function Fetch() As SecurityIdentifier
 		If _cached Is Nothing AndAlso Environment.OSVersion.Platform = PlatformID.Win32NT Then
-			Dim de As DirectoryEntry = New DirectoryEntry(String.Format("WinNT://{0},Computer", Environment.MachineName))
+			Using de As DirectoryEntry = New DirectoryEntry(String.Format("WinNT://{0},Computer", Environment.MachineName))
 
-			For Each child As DirectoryEntry In de.Children
-				Dim val As Byte() = CType(child.InvokeGet("objectSID"), Byte())
-				_cached = New SecurityIdentifier(val, 0)
-				Exit For
-			Next
+				For Each child As DirectoryEntry In de.Children
+					Try
+						Dim val As Byte() = CType(child.InvokeGet("objectSID"), Byte())
+						_cached = New SecurityIdentifier(val, 0)
+					Finally
+						child.Dispose()
+					End Try
+					Exit For
+				Next
+			End Using
 		End If
 
 		Return _cached

@@ -12,6 +12,7 @@ Public Class DebounceHelper
     Private _action As Action ' The action to be executed
     Private ReadOnly _lock As Object = New Object() ' Lock object for thread safety
     Private _disposed As Boolean = False ' Indicates whether the object has been disposed
+    Private _generation As Integer ' Identifies the most recently created timer
 
     ''' <summary>
     ''' Constructor to initialize with the debounce interval
@@ -44,20 +45,21 @@ Public Class DebounceHelper
             End If
 
             ' Create a new timer to execute the action after the specified interval
-            _timer = New Timer(AddressOf TimerCallback, Nothing, _intervalMs, Timeout.Infinite)
+            Interlocked.Increment(_generation)
+            _timer = New Timer(AddressOf TimerCallback, _generation, _intervalMs, Timeout.Infinite)
         End SyncLock
     End Sub
 
     ''' <summary>
     ''' Callback method executed by the timer after the debounce interval
     ''' </summary>
-    ''' <param name="state">State object (not used in this case)</param>
+    ''' <param name="state">Generation of the timer that fired</param>
     Private Sub TimerCallback(state As Object)
         ' The action runs while the lock is held, so Debounce or Dispose from another thread waits
         ' until it returns. Calls from the same thread re-enter the lock.
         SyncLock _lock
-            ' A callback that fires after Dispose does nothing.
-            If _disposed Then
+            ' A callback that fires after Dispose, or from a replaced timer, does nothing.
+            If _disposed OrElse Not _generation.Equals(state) Then
                 Return
             End If
 

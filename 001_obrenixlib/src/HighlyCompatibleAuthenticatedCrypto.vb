@@ -51,11 +51,14 @@ Public Class HighlyCompatibleAuthenticatedCrypto
             Return 0
         End If
 
+        Dim diff As Integer = 0
         For i = 0 To a.Length - 1
-            If a(i) <> b(i) Then
-                Return 0
-            End If
+            diff = diff Or (CInt(a(i)) Xor CInt(b(i)))
         Next
+
+        If diff <> 0 Then
+            Return 0
+        End If
 
         Return -1
     End Function

@@ -19,12 +19,13 @@ Public Class LogonSessionSID
     Public Shared Function Current() As SecurityIdentifier
 
         If _cached Is Nothing Then
+            Using identity As WindowsIdentity = WindowsIdentity.GetCurrent
 
             'Determine required size of the output structure
             Dim ReturnLength As Int32 = 0
             ' This call only learns the buffer size. It is expected to fail because no buffer is
             ' passed.
-            Dim status As Boolean = GetTokenInformation(WindowsIdentity.GetCurrent.Token, _
+            Dim status As Boolean = GetTokenInformation(identity.Token, _
                             TOKEN_INFORMATION_CLASS.TokenGroups, _
                             IntPtr.Zero, _
                             ReturnLength, _
@@ -36,7 +37,7 @@ Public Class LogonSessionSID
             ' The Finally frees the buffer on every path, including the early Return.
             Try
                 'Get our group membership
-                status = GetTokenInformation(WindowsIdentity.GetCurrent.Token, _
+                status = GetTokenInformation(identity.Token, _
                                 TOKEN_INFORMATION_CLASS.TokenGroups, _
                                 pUnsafeTokenInfo, _
                                 ReturnLength, _
@@ -71,6 +72,7 @@ Public Class LogonSessionSID
             Finally
                 Marshal.FreeHGlobal(pUnsafeTokenInfo)
             End Try
+            End Using
         End If
 
         Return _cached

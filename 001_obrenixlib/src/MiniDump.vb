@@ -7,7 +7,7 @@ Imports System.Diagnostics
 ''' </summary>
 Public Class MiniDump
 
-    <DllImport("dbghelp.dll")>
+    <DllImport("dbghelp.dll", SetLastError:=True)>
     Private Shared Function MiniDumpWriteDump(ByVal hProcess As IntPtr, _
     ByVal ProcessId As Int32, ByVal hFile As IntPtr, _
     ByVal DumpType As MINIDUMP_TYPE, ByVal ExceptionParam As IntPtr, _
@@ -61,7 +61,9 @@ Public Class MiniDump
         Using fs As FileStream = File.Open(fileToDump, FileMode.Create)
             ' With full memory, the dump can be as large as the process's memory. The file handle
             ' stays owned by fs, and its Using closes it after the write.
-            MiniDumpWriteDump(currentProcess.Handle, currentProcess.Id, fs.SafeFileHandle.DangerousGetHandle, MINIDUMP_TYPE.MiniDumpWithDataSegs Or MINIDUMP_TYPE.MiniDumpWithFullMemory, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero)
+            If Not MiniDumpWriteDump(currentProcess.Handle, currentProcess.Id, fs.SafeFileHandle.DangerousGetHandle, MINIDUMP_TYPE.MiniDumpWithDataSegs Or MINIDUMP_TYPE.MiniDumpWithFullMemory, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero) Then
+                Throw New IOException("MiniDumpWriteDump failed.", Marshal.GetHRForLastWin32Error())
+            End If
             fs.Flush()
         End Using
     End Sub

@@ -102,7 +102,7 @@ Public Module StringHelper
         End If
 
 
-        Dim s As String = d.ToString("G17",
+        Dim s As String = d.ToString("0.############################",
                                      Global.System.Globalization.CultureInfo.InvariantCulture)
 
 

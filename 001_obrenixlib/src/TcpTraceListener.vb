@@ -38,7 +38,9 @@ Public Class TcpTraceListener
             Return
         End Try
         If client Is Nothing Then Return
-        _clients.Add(client)
+        SyncLock _clients
+            _clients.Add(client)
+        End SyncLock
 
     End Sub
 
@@ -56,16 +58,23 @@ Public Class TcpTraceListener
 
     Public Overrides Sub Write(ByVal message As String)
         Try
-            If _clients.Count = 0 Then Return
-            message &= Environment.NewLine
+            Dim snapshot As TcpClient()
+            SyncLock _clients
+                If _clients.Count = 0 Then Return
+                snapshot = _clients.ToArray
+            End SyncLock
             Dim data As Byte() = Encoding.UTF8.GetBytes(message)
-            For Each client As TcpClient In _clients.ToArray
+            For Each client As TcpClient In snapshot
                 If Not client.Connected Then
-                    _clients.Remove(client)
+                    DropClient(client)
                 Else
-                    Dim stream As NetworkStream = client.GetStream()
-                    If stream Is Nothing Then Continue For
-                    stream.Write(data, 0, data.Length)
+                    Try
+                        Dim stream As NetworkStream = client.GetStream()
+                        If stream Is Nothing Then Continue For
+                        stream.Write(data, 0, data.Length)
+                    Catch ex_write As Exception
+                        DropClient(client)
+                    End Try
                 End If
             Next
         Catch ex As Exception
@@ -73,7 +82,34 @@ Public Class TcpTraceListener
     End Sub
 
     Public Overrides Sub WriteLine(ByVal message As String)
-        Write(message)
+        Write(message & Environment.NewLine)
+    End Sub
+
+    Private Sub DropClient(ByVal client As TcpClient)
+        SyncLock _clients
+            _clients.Remove(client)
+        End SyncLock
+        client.Close()
+    End Sub
+
+    Private Sub StopListening()
+        If _listener IsNot Nothing Then _listener.Stop()
+        SyncLock _clients
+            For Each client As TcpClient In _clients
+                client.Close()
+            Next
+            _clients.Clear()
+        End SyncLock
+    End Sub
+
+    Public Overrides Sub Close()
+        StopListening()
+        MyBase.Close()
+    End Sub
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then StopListening()
+        MyBase.Dispose(disposing)
     End Sub
 
 End Class

@@ -38,7 +38,12 @@ Public Class TripleDESHelper
 
         Dim p((input.Length - 1)) As Byte
         input.Position = 0
-        input.Read(p, 0, input.Length)
+        Dim n As Integer = 0
+        Do While n < p.Length
+            Dim r As Integer = input.Read(p, n, p.Length - n)
+            If r = 0 Then Exit Do
+            n += r
+        Loop
         Return Encrypt(password, salt, p)
 
     End Function
@@ -48,7 +53,7 @@ Public Class TripleDESHelper
                                    ByVal input As Stream) As Byte()
 
         Using cp = SetupCrypto(password, salt).CreateDecryptor()
-            Using cs As New CryptoStream(input, cp, CryptoStreamMode.Read)
+            Using cs As New CryptoStream(input, cp, CryptoStreamMode.Read, True)
                 Using ms As New MemoryStream()
                     cs.CopyTo(ms)
                     Return ms.ToArray()

@@ -56,7 +56,8 @@ Public Class Form1
     ' Passes the command line arguments to the matching sslgbgui.exe
     ' instead of just starting the EXE.
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles Me.Load
-        Dim psiSSLGB As New ProcessStartInfo("sslgbgui.exe", Environment.CommandLine)
+        Dim astrArgs As String() = Environment.GetCommandLineArgs()
+        Dim psiSSLGB As New ProcessStartInfo("sslgbgui.exe", String.Join(" ", astrArgs, 1, astrArgs.Length - 1))
         ' Must stay True: with shell execute the relative exe name is looked up in
         ' WorkingDirectory.
         psiSSLGB.UseShellExecute = True

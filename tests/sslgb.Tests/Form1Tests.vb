@@ -26,7 +26,8 @@ Public Class Form1Tests
             Assert.True(f.IsDisposed)
             Dim lines = File.ReadAllLines(Path.Combine(exeDir, "args.txt"))
             Assert.Equal(exeDir, lines(0))
-            Assert.Contains(Environment.GetCommandLineArgs()(0), lines(1))
+            Dim args = Environment.GetCommandLineArgs()
+            Assert.Equal(String.Join(" ", args.Skip(1)), lines(1))
         Finally
             If before Is Nothing Then key.DeleteValue("LastInstalledTo") Else key.SetValue("LastInstalledTo", before)
             key.Close()

@@ -37,7 +37,7 @@ Class WFWithAdvancedSecurity
         If String.IsNullOrEmpty(forFileName) Then Throw New ArgumentNullException("forFileName")
         If forFileName.IndexOfAny(System.IO.Path.GetInvalidPathChars()) >= 0 Then Throw New ArgumentException("Cannot contain invalid path characters", "forFileName")
         If Not System.IO.Path.IsPathRooted(forFileName) Then Throw New ArgumentException("Absolute path required", "forFileName")
-        If Not System.IO.File.Exists(forFileName) Then Throw New System.IO.FileNotFoundException("File does not exist", "forFileName")
+        If Not System.IO.File.Exists(forFileName) Then Throw New System.IO.FileNotFoundException("File does not exist", forFileName)
 
         ' Rules are matched by name only. An existing rule with this name is left untouched even
         ' if it points at another program.
@@ -86,7 +86,11 @@ Class WFWithAdvancedSecurity
     Public ReadOnly Property IsEnabled() As Boolean Implements IFirewall.IsEnabled
         Get
             ' Asks about the profiles active right now, not a fixed profile.
-            Return _policy.FirewallEnabled(CType(_policy.CurrentProfileTypes, NET_FW_PROFILE_TYPE2_))
+            Dim current As Integer = _policy.CurrentProfileTypes
+            For Each profile As NET_FW_PROFILE_TYPE2_ In New NET_FW_PROFILE_TYPE2_() {NET_FW_PROFILE_TYPE2_.NET_FW_PROFILE2_DOMAIN, NET_FW_PROFILE_TYPE2_.NET_FW_PROFILE2_PRIVATE, NET_FW_PROFILE_TYPE2_.NET_FW_PROFILE2_PUBLIC}
+                If (current And CInt(profile)) <> 0 AndAlso _policy.FirewallEnabled(profile) Then Return True
+            Next
+            Return False
         End Get
     End Property
 
@@ -96,7 +100,7 @@ Class WFWithAdvancedSecurity
         If String.IsNullOrEmpty(forFileName) Then Throw New ArgumentNullException("forFileName")
         If forFileName.IndexOfAny(System.IO.Path.GetInvalidPathChars()) >= 0 Then Throw New ArgumentException("Cannot contain invalid path characters", "forFileName")
         If Not System.IO.Path.IsPathRooted(forFileName) Then Throw New ArgumentException("Absolute path required", "forFileName")
-        If Not System.IO.File.Exists(forFileName) Then Throw New System.IO.FileNotFoundException("File does not exist", "forFileName")
+        If Not System.IO.File.Exists(forFileName) Then Throw New System.IO.FileNotFoundException("File does not exist", forFileName)
 
         ' Removing a missing rule does nothing, and the modify state is checked only when there is
         ' a rule to remove.

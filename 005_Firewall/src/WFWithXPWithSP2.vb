@@ -38,7 +38,7 @@ Class WFWithXPWithSP2
         If String.IsNullOrEmpty(forFileName) Then Throw New ArgumentNullException("forFileName")
         If forFileName.IndexOfAny(System.IO.Path.GetInvalidPathChars()) >= 0 Then Throw New ArgumentException("Cannot contain invalid path characters", "forFileName")
         If Not System.IO.Path.IsPathRooted(forFileName) Then Throw New ArgumentException("Absolute path required", "forFileName")
-        If Not System.IO.File.Exists(forFileName) Then Throw New System.IO.FileNotFoundException("File does not exist", "forFileName")
+        If Not System.IO.File.Exists(forFileName) Then Throw New System.IO.FileNotFoundException("File does not exist", forFileName)
 
         ' When the profile forbids exceptions, adding one throws instead of being ignored.
         If _mgr.LocalPolicy.CurrentProfile.ExceptionsNotAllowed Then
@@ -90,7 +90,7 @@ Class WFWithXPWithSP2
         If String.IsNullOrEmpty(forFileName) Then Throw New ArgumentNullException("forFileName")
         If forFileName.IndexOfAny(System.IO.Path.GetInvalidPathChars()) >= 0 Then Throw New ArgumentException("Cannot contain invalid path characters", "forFileName")
         If Not System.IO.Path.IsPathRooted(forFileName) Then Throw New ArgumentException("Absolute path required", "forFileName")
-        If Not System.IO.File.Exists(forFileName) Then Throw New System.IO.FileNotFoundException("File does not exist", "forFileName")
+        If Not System.IO.File.Exists(forFileName) Then Throw New System.IO.FileNotFoundException("File does not exist", forFileName)
 
         ' This check also blocks removal, so an authorization cannot be taken away while
         ' exceptions are disallowed.

@@ -151,6 +151,8 @@ Public Class LocationReactionDictionary
                 ' replaces existing entries.
                 old = _myList.Item(locationName)
                 _myList.Item(locationName) = value
+                RemoveHandler old.ChangedEvent, AddressOf ThingChanged
+                AddHandler value.ChangedEvent, AddressOf ThingChanged
                 _counters(old.Reaction) -= 1
                 _counters(value.Reaction) += 1
             End SyncLock
@@ -170,7 +172,7 @@ Public Class LocationReactionDictionary
         Return _myList.Keys.GetEnumerator
     End Function
     Public Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return _myList.GetEnumerator
+        Return _myList.Keys.GetEnumerator
     End Function
 
 

@@ -226,7 +226,7 @@ Public Class ReportEmergencyV2Form
     End Sub
 
     Private Function IsCustomAlert(emergency As Emergency) As Boolean
-        Return _customAlerts.ContainsKey(emergency.CategoryName)
+        Return _customAlerts IsNot Nothing AndAlso _customAlerts.ContainsKey(emergency.CategoryName)
     End Function
 
     Private Sub AttractionsOff()
@@ -289,15 +289,16 @@ Public Class ReportEmergencyV2Form
         If calculateOffset Then
             Dim offset = timestamp.Subtract(_startedAt)
 
-            ' Offsets are whole units rounded by CInt. For example, 75 s gives TotalMinutes 1.25
-            ' and shows "+1" minute. Entries without an offset use the culture's long time pattern
+            ' Second and minute offsets are whole units rounded by CInt, and hours are truncated. For
+            ' example, 75 s gives TotalMinutes 1.25 and shows "+1" minute, and 1 h 40 min shows
+            ' "+1" hour 40 minutes. Entries without an offset use the culture's long time pattern
             ' instead.
             If offset.TotalSeconds < 60 Then
                 prefix = String.Format("+{0}{1}", CInt(offset.TotalSeconds), My.Resources.localisable.ReportEmergencyForm_Timeline_AbbreviationForSecond)
             ElseIf offset.TotalMinutes < 60 Then
                 prefix = String.Format("+{0}{1}", CInt(offset.TotalMinutes), My.Resources.localisable.ReportEmergencyForm_Timeline_AbbreviationForMinute)
             Else
-                prefix = String.Format("+{0}{1}{2}{3}", CInt(offset.TotalHours), My.Resources.localisable.ReportEmergencyForm_Timeline_AbbreviationForHour, offset.Minutes, My.Resources.localisable.ReportEmergencyForm_Timeline_AbbreviationForMinute)
+                prefix = String.Format("+{0}{1}{2}{3}", CInt(Math.Floor(offset.TotalHours)), My.Resources.localisable.ReportEmergencyForm_Timeline_AbbreviationForHour, offset.Minutes, My.Resources.localisable.ReportEmergencyForm_Timeline_AbbreviationForMinute)
             End If
         Else
             prefix = timestamp.ToString("T")

@@ -119,7 +119,12 @@ Public Class Main
       End If
 
       _myTraceSource.TraceEvent(Diagnostics.TraceEventType.Verbose, 0, "Hub.Start")
-      h.Start()
+      Try
+        h.Start()
+      Catch
+        h.Dispose()
+        Throw
+      End Try
       ' The field is set only after Start succeeds. If Start throws, _hub stays Nothing and
       ' StopComponents skips it.
       _hub = h
@@ -141,6 +146,9 @@ Public Class Main
       _myTraceSource.TraceEvent(Diagnostics.TraceEventType.Verbose, 0, "StartComponents complete")
     Catch ex As Exception
       Log(ex, "StartComponents")
+      ExitCode = 1
+      Me.Stop()
+      Throw
     End Try
   End Sub
 
@@ -249,6 +257,7 @@ Public Class Main
       _internalActionTimer = New Threading.Timer(AddressOf InternalStartOfServiceComponents, Me, 25, Timeout.Infinite)
     Catch ex As Exception
       Log(ex, "OnStart")
+      Throw
     End Try
   End Sub
 

@@ -120,6 +120,7 @@ Class station_settings_upgrade_14178
             If Not String.IsNullOrEmpty(existing) Then
                 log.WriteLine(String.Format("{0}.Upgrade: existingSettings={1}", ClassNameForLog, existing))
             End If
+            Throw
         End Try
     End Sub
 End Class

@@ -61,7 +61,7 @@ Public Class ColleagueListEntry
             Else
                 ' CInt rounds the fractional seconds; a LastActivity in the future gives a
                 ' negative count.
-                Return CInt(DateTime.Now.Subtract(_lastActivity).TotalSeconds)
+                Return CInt(Math.Min(DateTime.Now.Subtract(_lastActivity).TotalSeconds, Integer.MaxValue))
             End If
         End Get
     End Property

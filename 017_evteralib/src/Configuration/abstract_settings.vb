@@ -276,7 +276,7 @@ Namespace Configuration
 
 			Try
 				Return SqlGeography.Parse(parm.Value)
-			Catch ex As FormatException
+			Catch ex As Exception
 				Throw New SettingFormatException(Me, xpath, parm.Value)
 			End Try
 		End Function

@@ -355,7 +355,7 @@ Namespace Configuration
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Return Me.SwitchType.GetHashCode() Xor Me.ConnectionParameters.GetHashCode() Xor Me.LocationName.GetHashCode() Xor Me.Trigger.GetHashCode() Xor Me.Within.GetHashCode() Xor Me.Threshold.GetHashCode() Xor Me.DisabledPeriodBetweenPresses.GetHashCode() Xor Me.Enabled.GetHashCode() Xor Me.CustomAlertKey.GetHashCode()
+            Return Me.SwitchType.GetHashCode() Xor Me.ConnectionParameters.Count.GetHashCode() Xor If(Me.LocationName, "").GetHashCode() Xor Me.Trigger.GetHashCode() Xor Me.Within.GetHashCode() Xor Me.Threshold.GetHashCode() Xor Me.DisabledPeriodBetweenPresses.GetHashCode() Xor Me.Enabled.GetHashCode() Xor If(Me.CustomAlertKey, "").GetHashCode()
         End Function
 
         ''' <summary>

@@ -23,13 +23,15 @@ Namespace Configuration
 
         ''' <summary>
         ''' Takes the last segment of the URI path and ignores any query string, e.g. path
-        ''' /dl/evtera-setup.msi gives "evtera-setup.msi". Source must be absolute, because AbsolutePath
-        ''' is not available on a relative Uri.
+        ''' /dl/evtera-setup.msi gives "evtera-setup.msi". A relative Source is read from its original
+        ''' string instead, because AbsolutePath is not available on a relative Uri.
         ''' </summary>
         Public ReadOnly Property Filename() As String
             Get
                 If Source Is Nothing Then
                     Return Nothing
+                ElseIf Not _source.IsAbsoluteUri Then
+                    Return Path.GetFileName(_source.OriginalString.Split("?"c, "#"c)(0))
                 Else
                     Return Path.GetFileName(_source.AbsolutePath)
                 End If

@@ -83,9 +83,12 @@ Namespace Configuration
 
             ' Type is set first, so an unsupported type throws before Points or Settings change.
             Type = FetchString(nav, "type")
-            ' The value is read through FetchInt and then converted to UInteger, as in
-            ' location_sense.
-            Points = CType(FetchInt(nav, "points", DEFAULT_POINTS), UInteger)
+            ' The value is read as text and parsed as UInteger, so the full range the setter
+            ' allows can be reloaded.
+            Dim pointsText As String = FetchString(nav, "points", CStr(DEFAULT_POINTS))
+            Dim value As UInteger
+            If Not UInteger.TryParse(pointsText, value) Then Throw New SettingFormatException(Me, "points", pointsText)
+            Points = value
             _settings = FetchKeyValuePairs(nav, "settings", AnEmptyDictionary())
         End Sub
 

@@ -77,7 +77,7 @@ Public Class GeoCoding
     Private Sub New(provider As GMapProvider)
         If provider Is Nothing Then Throw New ArgumentNullException("provider")
         ' The given GMapProvider must also implement GeocodingProvider.
-        _provider = CType(provider, GeocodingProvider)
+        _provider = TryCast(provider, GeocodingProvider)
         If _provider Is Nothing Then
             Throw New Exception(
                 String.Format("{0} does not implement GeocodingProvider", provider.GetType.Name))

@@ -31,7 +31,8 @@ Public Class GroupIdCategoryNamePair
     ''' Group ids must match exactly. Category names are compared ignoring case.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
-        Dim other As GroupIdCategoryNamePair = CType(obj, GroupIdCategoryNamePair)
+        Dim other As GroupIdCategoryNamePair = TryCast(obj, GroupIdCategoryNamePair)
+        If other Is Nothing Then Return False
         Return _groupId.Equals(other.GroupId) _
             AndAlso String.Compare(_categoryName, other.CategoryName, True) = 0
     End Function

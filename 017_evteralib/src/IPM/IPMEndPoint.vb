@@ -100,7 +100,15 @@ Public Class IPMEndPoint
         ' Read the length pre-pend.
         '
         Dim pre(3) As Byte
-        i = pipe.Read(pre, 0, pre.Length)
+        Dim preOff As Integer = 0
+        Do
+            i = pipe.Read(pre, preOff, pre.Length - preOff)
+            If i = 0 Then Exit Do
+            preOff += i
+        Loop Until preOff = pre.Length
+        If preOff > 0 AndAlso preOff < pre.Length Then
+            Throw New EndOfStreamException("Pipe closed while reading the length prefix")
+        End If
 
         ' A frame is a 4-byte length in machine byte order, little-endian on Windows, followed by
         ' that many UTF-8 bytes. The limit is 2^24 = 16,777,216 bytes.
@@ -118,6 +126,9 @@ Public Class IPMEndPoint
         ' bytes have arrived.
         Do
             i = pipe.Read(buf, off, remaining)
+            If i = 0 AndAlso remaining > 0 Then
+                Throw New EndOfStreamException("Pipe closed before the whole message arrived")
+            End If
             off += i
             remaining = buf.Length - off
         Loop Until remaining = 0

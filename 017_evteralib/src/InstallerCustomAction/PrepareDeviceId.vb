@@ -26,8 +26,8 @@ Namespace InstallerCustomAction
             ' Already has a device_id setting?
             Dim nav As XPathNavigator = doc.CreateNavigator()
             Dim selected As XPathNavigator = nav.SelectSingleNode("station_settings/device_id")
-            ' An empty device_id element counts as missing. A new one is appended and the empty
-            ' element stays in place.
+            ' An empty device_id element counts as missing. The empty element is given the new
+            ' value in place.
             If selected IsNot Nothing AndAlso selected.Value <> String.Empty Then
                 myTrace.TraceInformation("UpgradeContent: station.xml already contains a device_id setting")
                 Return settings
@@ -46,10 +46,14 @@ Namespace InstallerCustomAction
                 myTrace.TraceInformation("UpgradeContent: New device_id {0} from 1st available NIC", id)
             End If
 
-            Dim xmlDeviceId As XmlElement = doc.CreateElement("device_id")
-            xmlDeviceId.InnerText = id
-            ' Appended as the last child of the root element.
-            doc.DocumentElement.AppendChild(xmlDeviceId)
+            If selected IsNot Nothing Then
+                selected.SetValue(id)
+            Else
+                Dim xmlDeviceId As XmlElement = doc.CreateElement("device_id")
+                xmlDeviceId.InnerText = id
+                ' Appended as the last child of the root element.
+                doc.DocumentElement.AppendChild(xmlDeviceId)
+            End If
             ' The whole document is rewritten from XmlDocument. Whitespace is not preserved,
             ' because PreserveWhitespace is left at False.
             Return doc.OuterXml

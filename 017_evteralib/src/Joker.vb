@@ -113,8 +113,8 @@ Public Class Joker
         Else
             Dim parts() As String = {
                 "A",
-                _whenPlayed.ToString(StringDateFormat),
-                CStr(_duration.TotalSeconds)
+                _whenPlayed.ToString(StringDateFormat, InvariantCulture),
+                _duration.TotalSeconds.ToString(InvariantCulture)
             }
             Return String.Join("+", parts)
         End If
@@ -130,7 +130,7 @@ Public Class Joker
         If Not _parts(0).StartsWith("A") Then Throw New FormatException("Expected 1st part='A'")
         Dim res As New Joker
         res._whenPlayed = DateTime.ParseExact(_parts(1), StringDateFormat, InvariantCulture)
-        res._duration = TimeSpan.FromSeconds(Integer.Parse(_parts(2)))
+        res._duration = TimeSpan.FromSeconds(Double.Parse(_parts(2), InvariantCulture))
         Return res
     End Function
 
@@ -144,8 +144,8 @@ Public Class Joker
             Dim dt As TimeSpan = DateTime.Now.Subtract(_whenPlayed)
             Dim parts() As String = {
                 "R",
-                CStr(dt.TotalMilliseconds),
-                CStr(_duration.TotalSeconds)
+                dt.TotalMilliseconds.ToString(InvariantCulture),
+                _duration.TotalSeconds.ToString(InvariantCulture)
         }
             Return String.Join("+", parts)
         End If
@@ -159,10 +159,10 @@ Public Class Joker
         If _parts.Length < 3 Then Throw New FormatException("Expected 3 parts separated by +")
         If Not _parts(0).StartsWith("R") Then Throw New FormatException("Expected 1st part='R'")
         Dim res As New Joker
-        Dim dt As TimeSpan = TimeSpan.FromMilliseconds(Double.Parse(_parts(1)))
+        Dim dt As TimeSpan = TimeSpan.FromMilliseconds(Double.Parse(_parts(1), InvariantCulture))
         ' Transit delay between sender and receiver shifts the rebuilt play time by that amount.
         res._whenPlayed = DateTime.Now.Subtract(dt)
-        res._duration = TimeSpan.FromSeconds(Integer.Parse(_parts(2)))
+        res._duration = TimeSpan.FromSeconds(Double.Parse(_parts(2), InvariantCulture))
         Return res
     End Function
 

@@ -12,7 +12,7 @@ Namespace LocationSense
             Dim cp As New CreateParams()
             ' A window is needed so WndProc can receive messages.
             With cp
-                .Caption = If(Not String.IsNullOrEmpty(caption), caption, String.Format("AbstractSensorUsingMessageLoop {0}", New Guid().ToString()))
+                .Caption = If(Not String.IsNullOrEmpty(caption), caption, String.Format("AbstractSensorUsingMessageLoop {0}", Guid.NewGuid().ToString()))
             End With
             cp.ClassName = Nothing
             cp.Style = &H800000

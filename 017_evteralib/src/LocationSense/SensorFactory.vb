@@ -54,9 +54,17 @@ Namespace LocationSense
                 End Select
 
                 ' Set before Setup. Points below 1 throw here, and any exception, including one
-                ' from Setup, ends the whole call.
-                sensor.IncrementEvidenceBy = item.Points
-                sensor.Setup(item.Settings)
+                ' from Setup, tears down the sensors built so far and ends the whole call.
+                Try
+                    sensor.IncrementEvidenceBy = item.Points
+                    sensor.Setup(item.Settings)
+                Catch
+                    sensors.Add(sensor)
+                    For Each created In sensors
+                        created.Teardown()
+                    Next
+                    Throw
+                End Try
                 sensors.Add(sensor)
             Next
 

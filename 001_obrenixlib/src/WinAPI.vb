@@ -211,6 +211,10 @@ Public Class WinAPI
     Public Shared Function PowerRegisterSuspendResumeNotification(Flags As UInteger, ByRef Recipient As DEVICE_NOTIFY_SUBSCRIBE_PARAMETERS, ByRef RegistrationHandle As IntPtr) As UInteger
     End Function
 
+    <DllImport("powrprof.dll")>
+    Public Shared Function PowerUnregisterSuspendResumeNotification(RegistrationHandle As IntPtr) As UInteger
+    End Function
+
     <DllImport("user32.dll")>
     Public Shared Function GetLastInputInfo(ByRef plii As LASTINPUTINFO) As Boolean
     End Function

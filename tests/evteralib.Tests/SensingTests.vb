@@ -43,6 +43,17 @@ Public Class SensingTests
     End Sub
 
     <Fact>
+    Public Sub AnAutomaticResumeIsEvidence()
+        Dim resumed As New SystemHasResumed()
+        Dim raised = 0
+        AddHandler resumed.EvidenceDetected, Sub(s, e) Threading.Interlocked.Increment(raised)
+        ' Windows calls back with PBT_APMRESUMEAUTOMATIC (18) when the system wakes by itself.
+        GetType(SystemHasResumed).GetMethod("OnPowerEvent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(resumed, {IntPtr.Zero, 18UI, IntPtr.Zero})
+        Assert.True(Threading.SpinWait.SpinUntil(Function() raised = 1, 3000))
+        resumed.Teardown()
+    End Sub
+
+    <Fact>
     Public Sub BadConfigurationIsRefused()
         Assert.Throws(Of ArgumentOutOfRangeException)(Function() New SensorArray With {.BurdenOfProofThreshold = 0})
         Assert.Throws(Of ArgumentOutOfRangeException)(Function() SensorFactory.FromConfiguration(New List(Of sensor) From {Configured("TimeElapsed", 0, "starting_value_milliseconds", "30")}))

@@ -21,7 +21,7 @@ Public Class SystemHasResumed
     Private _notifyHandle As IntPtr = IntPtr.Zero
     'Power event type constants
     Private Const PBT_APMSUSPEND = 4
-    Private Const PBT_APMRESUMEAUTOMATIC = 10
+    Private Const PBT_APMRESUMEAUTOMATIC = 18
     Private Const PBT_APMRESUMESUSPEND = 7
     'C code from MS https://learn.microsoft.com/en-us/windows/win32/power/registering-for-power-setting-notifications
     'typedef ULONG(CALLBACK* DEVICE_NOTIFY_CALLBACK_ROUTINE)(PVOID Context, ULONG Type, PVOID Setting);
@@ -134,6 +134,10 @@ Public Class SystemHasResumed
         _paused = False
     End Sub
     Public Sub Teardown() Implements ISensor.Teardown
+        If _notifyHandle <> IntPtr.Zero Then
+            WinAPI.PowerUnregisterSuspendResumeNotification(_notifyHandle)
+            _notifyHandle = IntPtr.Zero
+        End If
         Dispose()
     End Sub
 

@@ -91,15 +91,22 @@ Imports obrenix.lib
             ' Only processes whose main module path contains this folder are killed. ToLower makes
             ' the match case-insensitive, and other processes named evtera are logged and left
             ' running.
-            If Not p.MainModule.FileName.ToLower.Contains("obrenix-amps\evtera\evtera.exe") Then
-                _log.WriteLine(String.Format("{0}.KillLegacyProcess: Ignoring process {1} ({2})", Me.GetType.FullName, p.Id, p.MainModule.FileName))
+            Dim mainModuleFileName As String
+            Try
+                mainModuleFileName = p.MainModule.FileName
+            Catch ex As System.ComponentModel.Win32Exception
+                _log.WriteLine(String.Format("{0}.KillLegacyProcess: Ignoring process {1} ({2})", Me.GetType.FullName, p.Id, ex.Message))
+                Continue For
+            End Try
+            If Not mainModuleFileName.ToLower.Contains("obrenix-amps\evtera\evtera.exe") Then
+                _log.WriteLine(String.Format("{0}.KillLegacyProcess: Ignoring process {1} ({2})", Me.GetType.FullName, p.Id, mainModuleFileName))
                 Continue For
             End If
             ' Kill throws InvalidOperationException if the process has already exited. Both
             ' exceptions are swallowed so one process cannot stop the install.
             Try
                 p.Kill()
-                _log.WriteLine(String.Format("{0}.KillLegacyProcess: Killed process {1} ({2})", Me.GetType.FullName, p.Id, p.MainModule.FileName))
+                _log.WriteLine(String.Format("{0}.KillLegacyProcess: Killed process {1} ({2})", Me.GetType.FullName, p.Id, mainModuleFileName))
             Catch ex As System.ComponentModel.Win32Exception
             Catch ex As InvalidOperationException
             End Try
@@ -309,7 +316,7 @@ Imports obrenix.lib
                         If benefit_of_legacy_config.MigrationWarnings.Length > 0 Then
                             _log.WriteLine(String.Format("{0}.Install: Warnings logged during migration", Me.GetType.FullName))
                             Try
-                                Using stream As FileStream = New FileStream(Constants.PathToMigrationLog, FileMode.OpenOrCreate, FileAccess.Write, FileShare.None)
+                                Using stream As FileStream = New FileStream(Constants.PathToMigrationLog, FileMode.Create, FileAccess.Write, FileShare.None)
                                     Using writer As StreamWriter = New StreamWriter(stream)
                                         writer.WriteLine("Upgrading site {0}, v{1} to v{2}", Licence.Fetch.SiteId.ToString, benefit_of_legacy_config.ClientVer, VersionInfo.MyFileVersion.ToString)
                                         writer.WriteLine("Date: {0}", Now())

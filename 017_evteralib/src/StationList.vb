@@ -90,12 +90,12 @@ Public Class StationList
         _dict.Clear()
     End Sub
     ''' <summary>
-    ''' Determines whether the dictionary contains the key of the specified key value pair.
+    ''' Determines whether the dictionary contains the specified key value pair.
     ''' </summary>
     ''' <param name="item"></param>
-    ''' <returns>true if the key of the specified pair is found in the Dictionary object; otherwise, false.</returns>
+    ''' <returns>true if the specified pair (key and value) is found in the Dictionary object; otherwise, false.</returns>
     Public Function Contains(item As KeyValuePair(Of Net.NetworkInformation.PhysicalAddress, Station)) As Boolean Implements System.Collections.Generic.ICollection(Of KeyValuePair(Of Net.NetworkInformation.PhysicalAddress, Station)).Contains
-        Return _dict.ContainsKey(item.Key)
+        Return DirectCast(_dict, ICollection(Of KeyValuePair(Of Net.NetworkInformation.PhysicalAddress, Station))).Contains(item)
     End Function
 
     Public Sub CopyTo(array() As KeyValuePair(Of Net.NetworkInformation.PhysicalAddress, Station), arrayIndex As Integer) Implements System.Collections.Generic.ICollection(Of KeyValuePair(Of Net.NetworkInformation.PhysicalAddress, Station)).CopyTo
@@ -155,7 +155,7 @@ Public Class StationList
             If Me.ContainsKey(value.Key) Then
                 Me.Item(value.Key) = value.Value.Clone
             Else
-                Me.Add(value.Key, value.Value)
+                Me.Add(value.Key, value.Value.Clone)
             End If
         Next
     End Sub

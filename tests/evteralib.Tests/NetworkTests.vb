@@ -68,7 +68,7 @@ Public Class NetworkTests
         ' the other subnet's master now reports d only: c goes, d comes, this subnet stays
         Dim d = NewStation(4, "198.51.100.8")
         stations.MergeStationsInSubnet(there, New StationList From {{d.ID, d}})
-        Assert.Equal({a, b, d}, stations.Values.OrderBy(Function(st) st.IP.ToString))
+        Assert.Equal({a.ID, b.ID, d.ID}, stations.Values.OrderBy(Function(st) st.IP.ToString).Select(Function(st) st.ID))
     End Sub
 
 End Class

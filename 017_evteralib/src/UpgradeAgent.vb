@@ -47,18 +47,23 @@ Friend Class UpgradeStoreItem
         Dim downloadedVersion As String  ' should become version but its a hack
         Dim wInstaller As WindowsInstaller.Installer = CreateObject("WindowsInstaller.Installer")
         Dim wDatabase As WindowsInstaller.Database = wInstaller.OpenDatabase(filename, WindowsInstaller.MsiOpenDatabaseMode.msiOpenDatabaseModeReadOnly)
+        Dim wView As WindowsInstaller.View = Nothing
         Try
             Dim selectionCriteria As String = "SELECT `Value` FROM `Property` WHERE `Property`='ProductVersion'"
 
-            Dim wView As WindowsInstaller.View = wDatabase.OpenView(selectionCriteria)
+            wView = wDatabase.OpenView(selectionCriteria)
             wView.Execute(Nothing)
             Dim wRecord As WindowsInstaller.Record = wView.Fetch()
             If wRecord Is Nothing Then
                 Throw New Exception("ShouldUpgrade: ProductVersion row not found in Property table")
             End If
             downloadedVersion = wRecord.StringData(1)
-            wView.Close()
         Finally
+            If wView IsNot Nothing Then wView.Close()
+            ' Off Windows the objects are managed stand-ins, which hold nothing to release.
+            For Each comObject As Object In {wView, wDatabase, wInstaller}
+                If comObject IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(comObject) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(comObject)
+            Next
             wDatabase = Nothing
             wInstaller = Nothing
         End Try
@@ -146,7 +151,7 @@ Public Class UpgradeAgent
             Dim hash = New HexString(suspect.Hash)
             traceSource.TraceEvent(TraceEventType.Information, 0, "UpgradeAgent downloaded {0}, version={1}, hash={2}", suspect.Filename, suspect.Version, hash.ToString)
         End If
-        _store.Add(suspect.Version, suspect)
+        _store(suspect.Version) = suspect
         _status = States.local
         Return True
     End Function
@@ -165,8 +170,9 @@ Public Class UpgradeAgent
             Else
                 ' No need to be admin on earlier than Vista.
             End If
-            Dim proc As Process = Process.Start(infoMsiexec)
-            traceSource.TraceEvent(TraceEventType.Information, 0, "UpgradeAgent TriggerInstall {0}", proc.Id)
+            Using proc As Process = Process.Start(infoMsiexec)
+                traceSource.TraceEvent(TraceEventType.Information, 0, "UpgradeAgent TriggerInstall {0}", proc.Id)
+            End Using
         Catch ex As Win32Exception
             If traceSource.Switch.ShouldTrace(TraceEventType.Error) Then
                 traceSource.TraceEvent(TraceEventType.Error, 0, "UpgradeAgent TriggerInstall {0}", ex.ToString)

@@ -176,9 +176,9 @@ Public Class NotificationMessage
             Case custom_alert.SourceOfTip.Configuration
                 ' TipWhenTriggered is a composite format string whose {0} gets the title-cased
                 ' display name: "fire in kitchen" becomes "Fire In Kitchen", while an all-caps
-                ' word such as "ICU" stays as it is. A stray brace in the custom text makes
-                ' String.Format throw FormatException.
-                messageBody = String.Format(alertType.TipWhenTriggered, _
+                ' word such as "ICU" stays as it is. A custom text that is not a valid
+                ' format string, such as one with a stray brace, is shown as it is.
+                messageBody = FormatTip(alertType.TipWhenTriggered, _
                                      Globalization.CultureInfo.CurrentCulture.TextInfo.ToTitleCase(alertType.DisplayName))
         End Select
 
@@ -201,12 +201,20 @@ Public Class NotificationMessage
                 messageBody = My.Resources.localisable.MainForm_TipWhenTriggeredIfColleaguesUnavailable_Text
 
             Case custom_alert.SourceOfTip.Configuration
-                messageBody = String.Format(alertType.TipWhenTriggeredIfColleaguesUnavailable, _
+                messageBody = FormatTip(alertType.TipWhenTriggeredIfColleaguesUnavailable, _
                                      Globalization.CultureInfo.CurrentCulture.TextInfo.ToTitleCase(alertType.DisplayName))
         End Select
 
         Return New NotificationMessage(Keys.ButtonTriggeredButAssistanceUnavailable, My.Resources.localisable.MainForm_TipWhenTriggeredIfColleaguesUnavailable_Caption, messageBody, ToolTipIcon.Warning)
 
+    End Function
+
+    Private Shared Function FormatTip(tip As String, displayName As String) As String
+        Try
+            Return String.Format(tip, displayName)
+        Catch ex As FormatException
+            Return tip
+        End Try
     End Function
 
 End Class

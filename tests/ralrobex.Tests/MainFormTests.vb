@@ -107,4 +107,12 @@ Public Class MainFormTests
             Assert.Null(Friendly(Of Emergency)(desk.Form, "_localEmergency"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ACustomTipGetsTheAlertNameOrIsShownAsItIsWhenItIsNoFormat()
+        Dim alert As New custom_alert With {.DisplayName = "fire in kitchen", .TipWhenTriggered = "{0} raised"}
+        Assert.Equal("Fire In Kitchen raised", NotificationMessage.ButtonTriggered(alert).Body)
+        alert.TipWhenTriggered = "Call {ext 22"
+        Assert.Equal("Call {ext 22", NotificationMessage.ButtonTriggered(alert).Body)
+    End Sub
 End Class

@@ -10,13 +10,15 @@ Namespace Hardware
 
         Private _timer As Threading.Timer
         Private _Within As TimeSpan = TimeSpan.FromSeconds(3)
+        Private _token As Object
 
         ''' <summary>
         ''' Disposing on the first tick limits each hold to one raise, even though the timer was
         ''' created with a period.
         ''' </summary>
-        Private Sub TimerTick()
+        Private Sub TimerTick(ByVal state As Object)
             SyncLock Me
+                If _timer Is Nothing OrElse state IsNot _token Then Return
                 _timer.Dispose()
                 _timer = Nothing
             End SyncLock
@@ -32,7 +34,8 @@ Namespace Hardware
                     _timer = Nothing
                 End If
                 If position = IHardwareSwitch.Positions.Down Then
-                    _timer = New Threading.Timer(AddressOf TimerTick, Nothing, _Within, _Within)
+                    _token = New Object()
+                    _timer = New Threading.Timer(AddressOf TimerTick, _token, _Within, _Within)
                 End If
             End SyncLock
         End Sub

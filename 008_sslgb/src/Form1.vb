@@ -47,9 +47,8 @@ Public Class Form1
     End Function
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles Me.Load
-        ' Environment.CommandLine includes this program's own path, so the child receives it ahead
-        ' of the screensaver arguments.
-        Dim Startinfo As New ProcessStartInfo("sslgbgui.exe", Environment.CommandLine)
+        Dim astrArgs As String() = Environment.GetCommandLineArgs()
+        Dim Startinfo As New ProcessStartInfo("sslgbgui.exe", String.Join(" ", astrArgs, 1, astrArgs.Length - 1))
         Try
             Startinfo.WorkingDirectory = GetEVTERA3InstalledPath()
         Catch ex As InstalledPathNotFoundException

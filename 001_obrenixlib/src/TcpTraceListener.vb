@@ -72,7 +72,7 @@ Public Class TcpTraceListener
                         Dim stream As NetworkStream = client.GetStream()
                         If stream Is Nothing Then Continue For
                         stream.Write(data, 0, data.Length)
-                    Catch ex_write As Exception
+                    Catch
                         DropClient(client)
                     End Try
                 End If

@@ -21,6 +21,7 @@ Public Class SettingsTests
         desk.Levels.Add(level)
         site.EscalationPaths.Add(desk.Id, desk)
         site.Groups.Add(3, New group With {.Id = 3, .Name = "Ward", .Whens = New when_list From {New [when] With {.UseEscalationPathId = "desk"}}})
+        site.customAlertsList.Add("customalert.fire", New custom_alert With {.Key = "customalert.fire", .DisplayName = "Fire", .Hint = "Fire!", .ImageResourceName = ""})
         site.Persist()
 
         site_settings.ForceRefresh()
@@ -32,6 +33,7 @@ Public Class SettingsTests
         Assert.Equal(-1, back.AttemptsAtSelfCorrectionBeforeFullRestart)
         Assert.Equal("desk", back.Groups(3).Whens(0).UseEscalationPathId)
         Assert.Equal({2}, back.EscalationPaths("desk").Levels(0).TargetGroups.ToArray())
+        Assert.Equal("Fire", back.customAlertsList("customalert.fire").DisplayName)
     End Sub
 
     <Fact>

@@ -1183,6 +1183,10 @@ Namespace Configuration
       Dim hostArray(_hosts.Count - 1) As host
       _hosts.Values.CopyTo(hostArray, 0)
       PutList(nav, GetType(host), hostArray)
+
+      Dim customAlertArray(_customAlertsList.Count - 1) As custom_alert
+      _customAlertsList.Values.CopyTo(customAlertArray, 0)
+      PutList(nav, GetType(custom_alert), customAlertArray)
       Put(nav, "ipm_connection_timeout_msecs", CStr(_IPMConnectionTimeoutMSecs))
 
       ' processing <latest_release>

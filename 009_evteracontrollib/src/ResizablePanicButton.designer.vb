@@ -9,6 +9,7 @@ Partial Class ResizablePanicButton
       If disposing AndAlso components IsNot Nothing Then
         components.Dispose()
       End If
+      If disposing Then _animationTimer.Dispose()
     Finally
       MyBase.Dispose(disposing)
     End Try

@@ -38,8 +38,9 @@ Public Class ResizablePanicButton
       _phase = value
 
       ' The animation restarts only on entry to Raised. Setting Raised again keeps the
-      ' current stage.
+      ' current stage, and any other phase stops it.
       If value = Phases.Raised And oldPhase <> Phases.Raised Then ResetAnimation()
+      If value <> Phases.Raised Then _animationTimer.Change(Threading.Timeout.Infinite, Threading.Timeout.Infinite)
       RefreshAppearance()
 
       ' This is raised after the appearance is refreshed and only on a real change, so handlers

@@ -49,6 +49,26 @@ Public Class ResizablePanicButtonTests
     End Sub
 
     <Fact>
+    Public Sub TheRaisedAnimationEndsWithThePhase()
+        Using f As New Form
+            Dim b As New ResizablePanicButton
+            f.Controls.Add(b)
+            f.Show()
+            Dim face = Friendly(Of BiStatePictureButton)(b, "PictureButton1")
+            b.Phase = Emergency.Phases.Raised
+            b.Phase = Emergency.Phases.AllClear
+            ' The animation would refresh the face once a second and undo what is set on it here.
+            face.State = PushState.Down
+            Dim until = Now.AddSeconds(2.5)
+            While Now < until
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+            Assert.Equal(PushState.Down, face.State)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DoubleClickIsRaisedOnlyWhenGood()
         Using f As New Form
             Dim b As New ResizablePanicButton

@@ -451,8 +451,9 @@ Public Class TriStatePictureButton
     End Sub
 
     Private Sub Held()
-        ' A hold of two seconds latches the button Down.
+        ' A hold of two seconds latches the button Down, and the release that follows is ignored.
         ChangeStateTo(PushState.Down)
+        ignoreNextMouseUp = True
         Me.ShowImage()
     End Sub
 

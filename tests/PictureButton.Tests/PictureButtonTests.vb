@@ -92,11 +92,13 @@ Public Class PictureButtonTests
 
     <Fact>
     Public Sub TriState_TwoSecondHoldLatchesDown_LeavingCancelsIt()
-        Dim f As New Form, held As New Tri, left As New Tri
+        Dim f As New Form, held As New Tri, left As New Tri, heldFromInbetween As New Tri With {.State = PushState.Inbetween}
         f.Controls.Add(held)
         f.Controls.Add(left)
+        f.Controls.Add(heldFromInbetween)
         f.Show()
         held.Press()
+        heldFromInbetween.Press()
         left.Press()
         left.LeaveIt()
         Dim until = Now.AddSeconds(3)
@@ -104,7 +106,10 @@ Public Class PictureButtonTests
             Application.DoEvents()
             Threading.Thread.Sleep(20)
         End While
+        held.Release()
+        heldFromInbetween.Release()
         Assert.Equal(PushState.Down, held.State)
+        Assert.Equal(PushState.Down, heldFromInbetween.State)
         Assert.Equal(PushState.Inbetween, left.State)
         f.Close()
     End Sub

@@ -6,7 +6,8 @@ Public Class ComputerSID
 	Private Shared _cached As SecurityIdentifier
 
 	''' <summary>
-	''' Caches the objectSID of the first child of the local computer entry. With no children,
+	''' Caches the account domain of the first child's objectSID, which is the computer's own SID
+	''' that local account SIDs extend with a relative id. With no children,
 	''' Nothing is returned and the lookup repeats next call. Off Windows there is no ADSI WinNT://
 	''' provider and no Windows computer SID, so Nothing is returned.
 	''' </summary>
@@ -17,7 +18,7 @@ Public Class ComputerSID
 				For Each child As DirectoryEntry In de.Children
 					Try
 						Dim val As Byte() = CType(child.InvokeGet("objectSID"), Byte())
-						_cached = New SecurityIdentifier(val, 0)
+						_cached = New SecurityIdentifier(val, 0).AccountDomainSid
 					Finally
 						child.Dispose()
 					End Try
